@@ -1,9 +1,6 @@
 Partial Module CompFEM3Com
     '一般共通モジュール
 
-    '汎用定数の定義
-    Public Const Pai As Single = 3.141593
-
     ''' <summary>
     ''' tr must allow indices up to (20, 27). Only the listed entries are assigned and all others
     ''' are left as they are, so a caller that needs zeros elsewhere must clear the array first.

@@ -1,0 +1,3 @@
+Public Class CompFEM3CalB
+
+End Class

@@ -1,0 +1,3 @@
+Public Class CompFEM3Calc
+
+End Class

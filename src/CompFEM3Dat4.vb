@@ -1,0 +1,3 @@
+Public Class CompFEM3Dat4
+
+End Class

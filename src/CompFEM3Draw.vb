@@ -1,0 +1,3 @@
+Public Class CompFEM3Draw
+
+End Class

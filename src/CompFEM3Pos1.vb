@@ -1,0 +1,3 @@
+Public Class CompFEM3Pos1
+
+End Class

@@ -1,0 +1,3 @@
+Public Class CompFEM3Pos6
+
+End Class

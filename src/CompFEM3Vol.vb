@@ -1,0 +1,3 @@
+Public Class CompFEM3Vol
+
+End Class
