@@ -553,8 +553,8 @@ thisline:
     Public Sub FileName(fxx As String, ByRef fxb As String)
         If True Then
             Dim k As Integer
-            ' The name is cut at the first dot, so "model.v2.dat" gives "model".
-            k = InStr(fxx, ".")
+            ' The name is cut at the first dot of the file name, so "dir.1\model.v2.dat" gives "dir.1\model".
+            k = InStr(Math.Max(InStrRev(fxx, "\"), InStrRev(fxx, "/")) + 1, fxx, ".")
             If k > 0 Then
                 fxb = Left(fxx, k - 1)
             Else
@@ -568,6 +568,8 @@ thisline:
         PerCnt.CounterName = "Available KBytes"
         ' The value is in kilobytes.
         FreeMemoryGet = PerCnt.NextValue
+        ' Where the counter is missing (Mono) it gives 0: the free memory then comes from the VB runtime.
+        If FreeMemoryGet <= 0 Then FreeMemoryGet = New Devices.ComputerInfo().AvailablePhysicalMemory / 1024
         PerCnt = Nothing
     End Function
     ''' <summary>

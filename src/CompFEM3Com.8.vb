@@ -590,4 +590,145 @@ Partial Module CompFEM3Com
             yb = Yupper - y1 * XYscale
         End If
     End Sub
+    ''' <summary>
+    ''' Projects the points xb, yb, zb of the elements in view (KdrawElem) with the view angles
+    ''' XRotate, YRotate, ZRotate, scales them into a picture of w x h pixels with 20-pixel margins
+    ''' and sorts the visible faces into KEorder and KSorder, as CompFEM3Dat9 does for its previews.
+    ''' </summary>
+    Public Sub ViewSet(ByRef gr As Graphics, ByVal w As Integer, ByVal h As Integer, _
+                       ByRef xb() As Single, ByRef yb() As Single, ByRef zb() As Single)
+        Dim i As Integer
+        Dim xmax, ymax As Single
+        Call AxisCheck(KE1, KE2, Rlenmax, AxisMax, AxisMin, xb, yb, zb)
+        For i = 1 To 3
+            CenterPos(i) = 0.5 * (AxisMin(i) + AxisMax(i))
+        Next i
+        For i = 1 To NpointC
+            Xmodel(i) = xb(i) - CenterPos(1)
+            Ymodel(i) = yb(i) - CenterPos(2)
+            Zmodel(i) = zb(i) - CenterPos(3)
+        Next i
+        DistFactor = 3
+        HFactor = 2
+        Eyeh = Rlenmax * HFactor
+        Rlenmodel = Rlenmax * DistFactor
+        Call TmatrixCalD(XRotate, YRotate, ZRotate, TransMat)
+        Call ModelTrans(NpointC, Xmodel, Ymodel, Zmodel)
+        Call CoordiChange(NpointC, Rlenmodel)
+        Call PerspecCalc(KE1, KE2, 0.8 * Rlenmax, Xview, Yview, Zview, Xscreen, Yscreen)
+        Xlower = 20
+        Xupper = w - 20
+        Ylower = 20
+        Yupper = h - 20
+        Call AxisCheckS(KE1, KE2, XaxisMin, xmax, YaxisMin, ymax, Xscreen, Yscreen)
+        Call DrawScale(gr.DpiX, gr.DpiY, Xupper - Xlower, Yupper - Ylower, XaxisMin, xmax, YaxisMin, ymax)
+        Call InnerCheck2(KE1, KE2)
+        Call EyeCheck(KE1, KE2, Xmodel, Ymodel, Zmodel)
+        Call SurfSort(KE1, KE2)
+        Call OutSideCheck()
+    End Sub
+    ''' <summary>
+    ''' Draws the sorted surfaces and line elements in KEorder order. n1 &gt; 0 marks node n1 with a
+    ''' red circle, and 0 draws no marker.
+    ''' </summary>
+    Public Sub SurfaceDrawC1( _
+    ByRef gr As Graphics, _
+    ByVal k1 As Integer, ByVal k2 As Integer, _
+    ByVal kind As Integer, _
+    ByVal n1 As Integer)
+        '
+        Dim ii, NN, KEnew As Integer
+        Dim jj, L, KS, Ncolor As Integer
+        Dim Xd1, Yd1, Rny, Rnx, X1, Y1 As Single
+        Dim xx(2), yy(2) As Single
+        Dim PColor As Color
+        Dim SolidPen As New Pen(Color.Black, 4)
+
+        For ii = 1 To CompFEM3Com.NSdraw
+            KEnew = CompFEM3Com.KEorder(ii)
+            KS = CompFEM3Com.KSorder(ii)
+            If KS > 0 Then
+                '
+                ' 表面積の作画
+                '
+                Call CompFEM3Com.SurfaceSet(KEnew, KS, CompFEM3Com.KsurfPoint)
+                For jj = 1 To 8
+                    L = CompFEM3Com.KsurfPoint(jj)
+                    X1 = CompFEM3Com.Xscreen(L)
+                    Y1 = CompFEM3Com.Yscreen(L)
+                    Call CompFEM3Com.XYCalc(X1, Y1)
+                    CompFEM3Com.Xdraw(jj) = X1
+                    CompFEM3Com.Ydraw(jj) = Y1
+                Next jj
+                ' Seven colors are cycled by material number, so materials 1 and 8 both draw
+                ' white. Material 0 gives -1 in VB Mod, which matches no case, so its surface is
+                ' not filled.
+                Ncolor = (CompFEM3Com.NumMatC(KEnew) - 1) Mod 7
+                Select Case Ncolor
+                    Case Is = 0
+                        Call CompFEM3Com.PaintExe(gr, 8, Color.White, kind)
+                    Case Is = 1
+                        Call CompFEM3Com.PaintExe(gr, 8, Color.LightBlue, kind)
+                    Case Is = 2
+                        Call CompFEM3Com.PaintExe(gr, 8, Color.LightGreen, kind)
+                    Case Is = 3
+                        Call CompFEM3Com.PaintExe(gr, 8, Color.LightCyan, kind)
+                    Case Is = 4
+                        Call CompFEM3Com.PaintExe(gr, 8, Color.LightPink, kind)
+                    Case Is = 5
+                        Call CompFEM3Com.PaintExe(gr, 8, Color.LightYellow, kind)
+                    Case Is = 6
+                        Call CompFEM3Com.PaintExe(gr, 8, Color.LightGray, kind)
+                End Select
+            Else
+                '
+                '   線要素作図
+                '
+                For jj = 1 To 2
+                    L = CompFEM3Com.NNelemC(KEnew, jj)
+                    X1 = CompFEM3Com.Xscreen(L)
+                    Y1 = CompFEM3Com.Yscreen(L)
+                    Call CompFEM3Com.XYCalc(X1, Y1)
+                    xx(jj) = X1
+                    yy(jj) = Y1
+                Next jj
+
+                ' The pen color is changed only with MultiColor on. Otherwise every line uses the
+                ' initial black 4-pixel pen.
+                If CompFEM3Com.MultiColor > 0 Then
+                    Call CompFEM3Com.ColorSet(CompFEM3Com.NumMatC(KEnew), PColor)
+                    SolidPen.Color = PColor
+                End If
+                gr.DrawLine(SolidPen, xx(1), yy(1), xx(2), yy(2))
+                ' 半径入り断面・矩形断面の場合
+                Select Case CompFEM3Com.KindEC(KEnew)
+                    ' Kind 3 is marked by a small circle 5% along from the first node, and kind 4
+                    ' by one 5% from the second node.
+                    Case Is = 3
+                        X1 = 0.95 * xx(1) + 0.05 * xx(2)
+                        Y1 = 0.95 * yy(1) + 0.05 * yy(2)
+                        Rny = 4
+                        Rnx = 2 * Rny
+                        gr.DrawEllipse(Pens.Cyan, X1 - Rny, Y1 - Rny, Rnx, Rnx)
+                    Case Is = 4
+                        X1 = 0.05 * xx(1) + 0.95 * xx(2)
+                        Y1 = 0.05 * yy(1) + 0.95 * yy(2)
+                        Rny = 4
+                        Rnx = 2 * Rny
+                        gr.DrawEllipse(Pens.Cyan, X1 - Rny, Y1 - Rny, Rnx, Rnx)
+                End Select
+            End If
+        Next ii
+        '
+        If n1 > 0 Then
+            X1 = CompFEM3Com.Xscreen(n1)
+            Y1 = CompFEM3Com.Yscreen(n1)
+            Call CompFEM3Com.XYCalc(X1, Y1)
+            Rny = 4
+            Rnx = 2 * Rny
+            gr.DrawEllipse(Pens.Red, X1 - Rny, Y1 - Rny, Rnx, Rnx)
+        End If
+        '
+    End Sub
+
 End Module
