@@ -43,4 +43,26 @@ Public Class PostViewTests
             Assert.Equal(Color.Blue.ToArgb(), ColorAt(f, 29, 33, 0.75))
         End Using
     End Sub
+
+    <Fact>
+    Public Sub DisplacementViewMovesTipByRatio()
+        Using f = OpenView(Of CompFEM3Pos6)(2, "model2.dat", DataFile("model2.rep"))
+            ' Tip node 20 moves 0.001403138 on a 1.9 long beam: 0.05 / (0.001403138 / 1.9) = 67.7.
+            Assert.Equal(67.0F, DispRatio)
+            Assert.Equal(Zdata(20) + 67 * Tdisp(20, 3), Znew(20))
+            f.TextBox1.Text = "100"
+            Assert.Equal(-0.1403138F, Znew(20), 5)
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub DisplacementViewDrawsModelWhenNothingMoves()
+        Dim rep = Path.Combine(Path.GetTempPath(), "zero.rep")
+        File.WriteAllLines(rep, {"＊＊ 変位の出力１ ＊＊", ""}.Concat(Enumerable.Range(1, 20).Select(Function(i) i & ", 0, 0, 0")))
+        DispRatio = 5
+        Using f = OpenView(Of CompFEM3Pos6)(2, "model2.dat", rep)
+            Assert.Equal("5", f.TextBox1.Text)
+            Assert.Equal(Xdata(20), Xnew(20))
+        End Using
+    End Sub
 End Class
