@@ -307,8 +307,8 @@ Partial Module CompFEM3Com
     Sub UFileAddA() 'データファイルの新規追加に伴う管理
         Dim i, j, k As Integer
         j = 0
-        For i = 2 To 6
-            ' UFileA(0) holds the name being added. If it already appears in slots 2 to 6, entries
+        For i = 1 To 6
+            ' UFileA(0) holds the name being added. If it already appears in slots 1 to 6, entries
             ' 0 to i-1 shift down one place, which overwrites the duplicate and puts the new name
             ' in slot 1.
             If UFileA(i) = UFileA(0) Then
