@@ -517,10 +517,10 @@ thisline:
                             nd = nd + 1
                             ws(ks) = -1
                             For kp = 1 To 6
-                                ' Only components greater than zero are carried over, so a zero or
-                                ' negative value never replaces the earlier one. Among several
-                                ' duplicates, the last positive value wins.
-                                If ForceC(ks, kp) > 0.0 Then ForceC(ke, kp) = ForceC(ks, kp)
+                                ' Only nonzero components are carried over, so a zero never
+                                ' replaces the earlier one. Among several duplicates, the last
+                                ' nonzero value wins.
+                                If ForceC(ks, kp) <> 0.0 Then ForceC(ke, kp) = ForceC(ks, kp)
                             Next kp
                         End If
                     Next ks

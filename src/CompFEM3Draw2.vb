@@ -664,16 +664,12 @@ Public Class CompFEM3Draw2
         Dim ip As Integer, i As Integer
         Dim knd As Integer, NM As Integer
         kh = 0 : ip = 0
-        knd = Val(Dtx.Rows(0)(0))
-        If knd < 0 Or knd > 4 Then
-            MsgBox("要素種類番号が間違っています！", , "入力エラー")
-            ' kh = -1 makes Button1_Click return without closing the dialog, so the entry can be
-            ' corrected.
-            kh = -1 : Exit Sub
-        End If
-        NM = Val(Dtx.Rows(0)(1))
+        ' EDatDispS builds the one column 材料番号, so the material is read from column 0.
+        NM = Val(Dtx.Rows(0)(0))
         If NM = 0 Then
             MsgBox("材料番号が間違っています！", , "入力エラー")
+            ' kh = -1 makes Button1_Click return without closing the dialog, so the entry can be
+            ' corrected.
             kh = -1 : Exit Sub
         End If
         '
@@ -1568,6 +1564,9 @@ Public Class CompFEM3Draw2
     End Sub
 
     Private Sub CompFEM3Draw2_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+        ' Cleared before the display routines, so the spring hints SDatDisp and SDatDispS set
+        ' in Label5 stay.
+        Label5.Text = ""
         If KDrawDatMod = 0 Then '一つずつの変更
             Select Case KmouseDset
                 Case 1 '要素関連入力
@@ -1612,9 +1611,6 @@ Public Class CompFEM3Draw2
                     Call SDatDispS()
             End Select
         End If
-        ' This runs after the display routines, so the Label5 text set by SDatDisp and SDatDispS
-        ' is replaced with an empty string.
-        Label5.Text = ""
     End Sub
 
     Private Sub DataGrid1_MouseUp(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles DataGrid1.MouseUp
