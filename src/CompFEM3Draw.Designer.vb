@@ -31,10 +31,16 @@ Partial Class CompFEM3Draw
     Friend WithEvents TextBox2 As System.Windows.Forms.TextBox
     Friend WithEvents TextBox3 As System.Windows.Forms.TextBox
     Friend WithEvents Button1 As System.Windows.Forms.Button
-    Friend WithEvents Label5 As System.Windows.Forms.Label
-    Friend WithEvents ComboBox1 As System.Windows.Forms.ComboBox
-    Friend WithEvents Label6 As System.Windows.Forms.Label
-    Friend WithEvents ComboBox2 As System.Windows.Forms.ComboBox
+    Friend WithEvents GroupBox3 As System.Windows.Forms.GroupBox
+    Friend WithEvents RadioButton1 As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButton2 As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButton3 As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButton4 As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButton5 As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButton6 As System.Windows.Forms.RadioButton
+    Friend WithEvents GroupBox4 As System.Windows.Forms.GroupBox
+    Friend WithEvents RadioButton7 As System.Windows.Forms.RadioButton
+    Friend WithEvents RadioButton8 As System.Windows.Forms.RadioButton
     Friend WithEvents Label7 As System.Windows.Forms.Label
     Friend WithEvents Button2 As System.Windows.Forms.Button
     <System.Diagnostics.DebuggerStepThrough()> _
@@ -53,15 +59,23 @@ Partial Class CompFEM3Draw
         Me.TextBox2 = New System.Windows.Forms.TextBox()
         Me.TextBox3 = New System.Windows.Forms.TextBox()
         Me.Button1 = New System.Windows.Forms.Button()
-        Me.Label5 = New System.Windows.Forms.Label()
-        Me.ComboBox1 = New System.Windows.Forms.ComboBox()
-        Me.Label6 = New System.Windows.Forms.Label()
-        Me.ComboBox2 = New System.Windows.Forms.ComboBox()
+        Me.GroupBox3 = New System.Windows.Forms.GroupBox()
+        Me.RadioButton1 = New System.Windows.Forms.RadioButton()
+        Me.RadioButton2 = New System.Windows.Forms.RadioButton()
+        Me.RadioButton3 = New System.Windows.Forms.RadioButton()
+        Me.RadioButton4 = New System.Windows.Forms.RadioButton()
+        Me.RadioButton5 = New System.Windows.Forms.RadioButton()
+        Me.RadioButton6 = New System.Windows.Forms.RadioButton()
+        Me.GroupBox4 = New System.Windows.Forms.GroupBox()
+        Me.RadioButton7 = New System.Windows.Forms.RadioButton()
+        Me.RadioButton8 = New System.Windows.Forms.RadioButton()
         Me.Label7 = New System.Windows.Forms.Label()
         Me.Button2 = New System.Windows.Forms.Button()
         CType(Me.PictureBox1, System.ComponentModel.ISupportInitialize).BeginInit()
         Me.GroupBox1.SuspendLayout()
         Me.GroupBox2.SuspendLayout()
+        Me.GroupBox3.SuspendLayout()
+        Me.GroupBox4.SuspendLayout()
         Me.SuspendLayout()
         '
         'PictureBox1
@@ -194,56 +208,113 @@ Partial Class CompFEM3Draw
         Me.Button1.Text = "再作画"
         Me.Button1.UseVisualStyleBackColor = False
         '
-        'Label5
+        'GroupBox3
         '
-        Me.Label5.Location = New System.Drawing.Point(664, 290)
-        Me.Label5.Name = "Label5"
-        Me.Label5.Size = New System.Drawing.Size(192, 16)
-        Me.Label5.TabIndex = 4
-        Me.Label5.Text = "変更するデータの種類"
+        Me.GroupBox3.Controls.Add(Me.RadioButton1)
+        Me.GroupBox3.Controls.Add(Me.RadioButton2)
+        Me.GroupBox3.Controls.Add(Me.RadioButton3)
+        Me.GroupBox3.Controls.Add(Me.RadioButton4)
+        Me.GroupBox3.Controls.Add(Me.RadioButton5)
+        Me.GroupBox3.Controls.Add(Me.RadioButton6)
+        Me.GroupBox3.Location = New System.Drawing.Point(664, 284)
+        Me.GroupBox3.Name = "GroupBox3"
+        Me.GroupBox3.Size = New System.Drawing.Size(192, 164)
+        Me.GroupBox3.TabIndex = 4
+        Me.GroupBox3.TabStop = False
+        Me.GroupBox3.Text = "変更するデータの種類"
         '
-        'ComboBox1
+        'RadioButton1
         '
-        Me.ComboBox1.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.ComboBox1.Items.AddRange(New Object() {"1: 要素の材料番号", "2: 拘束節点", "3: 拘束面", "4: 節点荷重", "5: 表面分布荷重", "6: バネ支持"})
-        Me.ComboBox1.Location = New System.Drawing.Point(664, 310)
-        Me.ComboBox1.Name = "ComboBox1"
-        Me.ComboBox1.Size = New System.Drawing.Size(192, 20)
-        Me.ComboBox1.TabIndex = 5
+        Me.RadioButton1.Checked = True
+        Me.RadioButton1.Location = New System.Drawing.Point(16, 18)
+        Me.RadioButton1.Name = "RadioButton1"
+        Me.RadioButton1.Size = New System.Drawing.Size(160, 20)
+        Me.RadioButton1.TabIndex = 0
+        Me.RadioButton1.Text = "1: 要素の材料番号"
         '
-        'Label6
+        'RadioButton2
         '
-        Me.Label6.Location = New System.Drawing.Point(664, 344)
-        Me.Label6.Name = "Label6"
-        Me.Label6.Size = New System.Drawing.Size(192, 16)
-        Me.Label6.TabIndex = 6
-        Me.Label6.Text = "選択の方法"
+        Me.RadioButton2.Location = New System.Drawing.Point(16, 42)
+        Me.RadioButton2.Name = "RadioButton2"
+        Me.RadioButton2.Size = New System.Drawing.Size(160, 20)
+        Me.RadioButton2.TabIndex = 1
+        Me.RadioButton2.Text = "2: 拘束節点"
         '
-        'ComboBox2
+        'RadioButton3
         '
-        Me.ComboBox2.DropDownStyle = System.Windows.Forms.ComboBoxStyle.DropDownList
-        Me.ComboBox2.Items.AddRange(New Object() {"一つずつ変更", "一括変更"})
-        Me.ComboBox2.Location = New System.Drawing.Point(664, 364)
-        Me.ComboBox2.Name = "ComboBox2"
-        Me.ComboBox2.Size = New System.Drawing.Size(192, 20)
-        Me.ComboBox2.TabIndex = 7
+        Me.RadioButton3.Location = New System.Drawing.Point(16, 66)
+        Me.RadioButton3.Name = "RadioButton3"
+        Me.RadioButton3.Size = New System.Drawing.Size(160, 20)
+        Me.RadioButton3.TabIndex = 2
+        Me.RadioButton3.Text = "3: 拘束面"
+        '
+        'RadioButton4
+        '
+        Me.RadioButton4.Location = New System.Drawing.Point(16, 90)
+        Me.RadioButton4.Name = "RadioButton4"
+        Me.RadioButton4.Size = New System.Drawing.Size(160, 20)
+        Me.RadioButton4.TabIndex = 3
+        Me.RadioButton4.Text = "4: 節点荷重"
+        '
+        'RadioButton5
+        '
+        Me.RadioButton5.Location = New System.Drawing.Point(16, 114)
+        Me.RadioButton5.Name = "RadioButton5"
+        Me.RadioButton5.Size = New System.Drawing.Size(160, 20)
+        Me.RadioButton5.TabIndex = 4
+        Me.RadioButton5.Text = "5: 表面分布荷重"
+        '
+        'RadioButton6
+        '
+        Me.RadioButton6.Location = New System.Drawing.Point(16, 138)
+        Me.RadioButton6.Name = "RadioButton6"
+        Me.RadioButton6.Size = New System.Drawing.Size(160, 20)
+        Me.RadioButton6.TabIndex = 5
+        Me.RadioButton6.Text = "6: バネ支持"
+        '
+        'GroupBox4
+        '
+        Me.GroupBox4.Controls.Add(Me.RadioButton7)
+        Me.GroupBox4.Controls.Add(Me.RadioButton8)
+        Me.GroupBox4.Location = New System.Drawing.Point(664, 456)
+        Me.GroupBox4.Name = "GroupBox4"
+        Me.GroupBox4.Size = New System.Drawing.Size(192, 44)
+        Me.GroupBox4.TabIndex = 5
+        Me.GroupBox4.TabStop = False
+        Me.GroupBox4.Text = "選択の方法"
+        '
+        'RadioButton7
+        '
+        Me.RadioButton7.Checked = True
+        Me.RadioButton7.Location = New System.Drawing.Point(16, 18)
+        Me.RadioButton7.Name = "RadioButton7"
+        Me.RadioButton7.Size = New System.Drawing.Size(80, 20)
+        Me.RadioButton7.TabIndex = 0
+        Me.RadioButton7.Text = "一つずつ"
+        '
+        'RadioButton8
+        '
+        Me.RadioButton8.Location = New System.Drawing.Point(104, 18)
+        Me.RadioButton8.Name = "RadioButton8"
+        Me.RadioButton8.Size = New System.Drawing.Size(80, 20)
+        Me.RadioButton8.TabIndex = 1
+        Me.RadioButton8.Text = "一括"
         '
         'Label7
         '
-        Me.Label7.Location = New System.Drawing.Point(664, 400)
+        Me.Label7.Location = New System.Drawing.Point(664, 508)
         Me.Label7.Name = "Label7"
-        Me.Label7.Size = New System.Drawing.Size(192, 112)
-        Me.Label7.TabIndex = 8
-        Me.Label7.Text = "作画した構造をマウスで囲むと、範囲内の要素・面・節点のデータを変更できます。" & _
-            "一つずつ変更では、囲んだ面のうち最も手前の面（部材要素）を選びます。"
+        Me.Label7.Size = New System.Drawing.Size(192, 64)
+        Me.Label7.TabIndex = 6
+        Me.Label7.Text = "構造をマウスで囲むと、範囲内のデータを変更します。一つずつでは、囲んだ面のうち最も手前の面（部材）を選びます。"
         '
         'Button2
         '
         Me.Button2.BackColor = System.Drawing.SystemColors.ControlLight
-        Me.Button2.Location = New System.Drawing.Point(720, 528)
+        Me.Button2.Location = New System.Drawing.Point(720, 580)
         Me.Button2.Name = "Button2"
         Me.Button2.Size = New System.Drawing.Size(80, 24)
-        Me.Button2.TabIndex = 9
+        Me.Button2.TabIndex = 7
         Me.Button2.Text = "終了"
         Me.Button2.UseVisualStyleBackColor = False
         '
@@ -251,13 +322,11 @@ Partial Class CompFEM3Draw
         '
         Me.AutoScaleBaseSize = New System.Drawing.Size(5, 12)
         Me.BackColor = System.Drawing.SystemColors.ControlLightLight
-        Me.ClientSize = New System.Drawing.Size(868, 576)
+        Me.ClientSize = New System.Drawing.Size(868, 616)
         Me.Controls.Add(Me.Button2)
         Me.Controls.Add(Me.Label7)
-        Me.Controls.Add(Me.ComboBox2)
-        Me.Controls.Add(Me.Label6)
-        Me.Controls.Add(Me.ComboBox1)
-        Me.Controls.Add(Me.Label5)
+        Me.Controls.Add(Me.GroupBox4)
+        Me.Controls.Add(Me.GroupBox3)
         Me.Controls.Add(Me.GroupBox2)
         Me.Controls.Add(Me.GroupBox1)
         Me.Controls.Add(Me.Label1)
@@ -268,6 +337,8 @@ Partial Class CompFEM3Draw
         Me.GroupBox1.ResumeLayout(False)
         Me.GroupBox2.ResumeLayout(False)
         Me.GroupBox2.PerformLayout()
+        Me.GroupBox3.ResumeLayout(False)
+        Me.GroupBox4.ResumeLayout(False)
         Me.ResumeLayout(False)
 
     End Sub

@@ -1,7 +1,7 @@
 ''' <summary>
 ''' Draws the loaded structure and edits its data by picking: the mouse rectangle selects
-''' elements, faces or nodes, and CompFEM3Draw2 edits the data kind chosen in ComboBox1
-''' (KmouseDset 1-6) one at a time or in bulk (ComboBox2, KDrawDatMod 0 / 1).
+''' elements, faces or nodes, and CompFEM3Draw2 edits the data kind chosen with RadioButton1-6
+''' (KmouseDset 1-6) one at a time or in bulk (RadioButton7 / 8, KDrawDatMod 0 / 1).
 ''' </summary>
 Public Class CompFEM3Draw
     ''' <summary>
@@ -87,8 +87,9 @@ Public Class CompFEM3Draw
     ''' </summary>
     Private Sub MousePick()
         Dim nd, ns, ke, ks, k1, k2 As Integer
-        KmouseDset = ComboBox1.SelectedIndex + 1
-        KDrawDatMod = ComboBox2.SelectedIndex
+        KmouseDset = Array.IndexOf({RadioButton1.Checked, RadioButton2.Checked, RadioButton3.Checked, _
+            RadioButton4.Checked, RadioButton5.Checked, RadioButton6.Checked}, True) + 1
+        KDrawDatMod = IIf(RadioButton8.Checked, 1, 0)
         nd = 0
         If KDrawDatMod = 0 Then '一つずつの変更
             Call ElemSearch3(nd)
@@ -141,8 +142,6 @@ Public Class CompFEM3Draw
 
     Private Sub CompFEM3Draw_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ReDim KAppSide(NelemC, 6), KAppPoint(NpointC), KdrawElemOld(NelemC)
-        ComboBox1.SelectedIndex = 0
-        ComboBox2.SelectedIndex = 0
         Call DrawExecute()
     End Sub
 

@@ -8,8 +8,8 @@ Public Class DrawTests
         Elem3DPrep()
         Using f As New CompFEM3Draw
             f.Show()
-            f.ComboBox1.SelectedIndex = kind - 1
-            f.ComboBox2.SelectedIndex = 1
+            CType(f.GroupBox3.Controls("RadioButton" & kind), RadioButton).Checked = True
+            f.RadioButton8.Checked = True
             Dim x1 = Single.MaxValue, y1 = Single.MaxValue, x2 = Single.MinValue, y2 = Single.MinValue
             For Each n In nodes
                 Dim x = Xscreen(n), y = Yscreen(n)
