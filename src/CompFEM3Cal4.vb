@@ -62,7 +62,7 @@ Public Class CompFEM3Cal4
         SwK.WriteLine(CbuK)
         '
         KK = 0
-        For L = 1 To NboundPC
+        For L = 1 To Nbound
             For I = 1 To 6
                 Ebuf(I) = 0
             Next
@@ -97,7 +97,7 @@ Public Class CompFEM3Cal4
                         For M = 1 To MS
                             II = II + 1
                             KK = Lcomp(I + M)
-                            If KK > 0 Then Zbuf(II) = Tf(KK)
+                            If KK > 0 Then Zbuf(II) = Tf(KK) Else Zbuf(II) = 0
                         Next
                     Next
                     If KindEC(N) = 0 Then
@@ -1100,10 +1100,12 @@ Public Class CompFEM3Cal4
                         E = zbuf(I - 6)
                     Case Else
                         E = EForce(jj + I)
+                        ' A truss carries no moment.
+                        If I > 3 And KindEC(ie) = 1 Then E = 0
                 End Select
                 If I < 7 Then
-                    KEfmax(I) = 1
-                    KEfmin(I) = 1
+                    KEfmax(I) = ie
+                    KEfmin(I) = ie
                     KPfmax(I) = ii
                     KPfmin(I) = ii
                     Zfmax(I) = E
@@ -1111,24 +1113,24 @@ Public Class CompFEM3Cal4
                 ElseIf I < 11 Then
                     Select Case I
                         Case 7
-                            KEfmax(7) = 1
+                            KEfmax(7) = ie
                             KPfmax(7) = ii
                             Zfmax(7) = E
                         Case 8
-                            KEfmin(7) = 1
+                            KEfmin(7) = ie
                             KPfmin(7) = ii
                             Zfmin(7) = E
                         Case 9
-                            KEfmax(8) = 1
+                            KEfmax(8) = ie
                             KPfmax(8) = ii
                             Zfmax(8) = E
                         Case 10
-                            KEfmin(8) = 1
+                            KEfmin(8) = ie
                             KPfmin(8) = ii
                             Zfmin(8) = E
                     End Select
                 Else
-                    KEfmax(I - 2) = 1
+                    KEfmax(I - 2) = ie
                     KPfmax(I - 2) = ii
                     Zfmax(I - 2) = E
                 End If
@@ -1144,6 +1146,7 @@ Public Class CompFEM3Cal4
                     E = zbuf(I - 6)
                 Case Else
                     E = EForce(jj + I)
+                    If I > 3 And KindEC(ie) = 1 Then E = 0
             End Select
             If I < 7 Then
                 If E < Zfmin(I) Then
@@ -1251,9 +1254,9 @@ Public Class CompFEM3Cal4
                     EForce(NS + 3) = Eu(3) + BarZShear(I, N)
                     Ebuf(0) = EForce(NS + 1) / Ecs
                     KB = 0
-                    ' Only kinds 2 and 3 take the bending branch. Kinds 1 and 4 report axial
-                    ' stress alone, with bending and torsion stresses 0.
-                    If KindEC(I) = 2 Or KindEC(I) = 3 Then KB = 1
+                    ' Members (kinds 2 to 4) take the bending branch. Trusses (kind 1) report
+                    ' axial stress alone, with bending and torsion stresses 0.
+                    If KindEC(I) > 1 Then KB = 1
                     If KB = 0 Then
                         For L = 1 To 6
                             Ebuf(L) = 0
@@ -1333,6 +1336,8 @@ Public Class CompFEM3Cal4
         Next
         For I = 4 To 6
             E = EForce(Jj + I)
+            ' A truss carries no moment.
+            If KindEC(Ie) = 1 Then E = 0
             CbuK = CbuK + ",  " + Str(E)
         Next
         For I = 1 To 6

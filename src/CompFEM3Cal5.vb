@@ -115,8 +115,7 @@ Public Class CompFEM3Cal5
                     '
                     '   変位のベクトルをセットする
                     M = 0
-                    ' BS follows the element's DOF order. Slots whose DOF was eliminated keep
-                    ' their prior contents.
+                    ' BS follows the element's DOF order. Slots whose DOF was eliminated are 0.
                     For KB = 1 To Nbase
                         J = CompFEM3Com.NNelemC(Ie, KB)
                         I = CompFEM3Com.NvarPSum(CompFEM3Com.Kcomp(J) - 1)
@@ -125,6 +124,8 @@ Public Class CompFEM3Cal5
                             K = CompFEM3Com.Lcomp(I + KD)
                             If K > 0 Then
                                 BS(M) = CompFEM3Com.Tf(K)
+                            Else
+                                BS(M) = 0.0!
                             End If
                         Next KD
                     Next KB
@@ -1168,30 +1169,32 @@ Public Class CompFEM3Cal5
                         R = zbuf(0)
                     Case 1 To 6
                         R = CompFEM3Com.EForce(Jj + I)
+                        '   トラス部材はモーメントなし
+                        If I > 3 And CompFEM3Com.KindEC(Ie) = 1 Then R = 0.0!
                     Case Else
                         R = zbuf(I - 6)
                 End Select
                 If I < 7 Then
                     '
                     '   軸応力～曲げモーメントまで
-                    KEfmax(I) = 1 : KEfmin(I) = 1 : KPfmax(I) = Ii : KPfmin(I) = Ii
+                    KEfmax(I) = Ie : KEfmin(I) = Ie : KPfmax(I) = Ii : KPfmin(I) = Ii
                     Zfmax(I) = R : Zfmin(I) = R
                 Else
                     '
                     '   最大、最小応力の初期設定
                     Select Case I
                         Case 7
-                            KEfmax(7) = 1 : KPfmax(7) = Ii : Zfmax(7) = R
+                            KEfmax(7) = Ie : KPfmax(7) = Ii : Zfmax(7) = R
                         Case 8
-                            KEfmin(7) = 1 : KPfmin(7) = Ii : Zfmin(7) = R
+                            KEfmin(7) = Ie : KPfmin(7) = Ii : Zfmin(7) = R
                         Case 9
-                            KEfmax(8) = 1 : KPfmax(8) = Ii : Zfmax(8) = R
+                            KEfmax(8) = Ie : KPfmax(8) = Ii : Zfmax(8) = R
                         Case 10
-                            KEfmin(8) = 1 : KPfmin(8) = Ii : Zfmin(8) = R
+                            KEfmin(8) = Ie : KPfmin(8) = Ii : Zfmin(8) = R
                         Case Else
                             '
                             '   それ以外の最大値
-                            KEfmax(I - 2) = 1 : KPfmax(I - 2) = Ii : Zfmax(I - 2) = R
+                            KEfmax(I - 2) = Ie : KPfmax(I - 2) = Ii : Zfmax(I - 2) = R
                     End Select
                 End If
             Next I
@@ -1205,6 +1208,7 @@ Public Class CompFEM3Cal5
                         R = zbuf(0)
                     Case 1 To 6
                         R = CompFEM3Com.EForce(Jj + I)
+                        If I > 3 And CompFEM3Com.KindEC(Ie) = 1 Then R = 0.0!
                     Case Else
                         R = zbuf(I - 6)
                 End Select
@@ -1415,6 +1419,8 @@ Public Class CompFEM3Cal5
         '   モーメントの設定
         For L = 4 To 6
             RA = CompFEM3Com.EForce(Jj + L)
+            '   トラス部材はモーメントなし
+            If CompFEM3Com.KindEC(Ie) = 1 Then RA = 0.0!
             [As] = [As] & ",  " & Str(RA)
         Next L
         '
@@ -2762,17 +2768,6 @@ Public Class CompFEM3Cal5
         ac = "変数項目、  最大値、        節点番号"
         SwK.WriteLine(ac)
         CompFEM3Com.CalcRes += CompFEM3Com.Cr & ac
-        SwK.WriteLine("-----------------------------------------------")
-        '
-        ac = "＜最大値データ（変位）＞"
-        SwK.WriteLine(ac)
-        CompFEM3Com.CalcRes = ac
-        ac = "注）絶対値の最大。"
-        SwK.WriteLine(ac)
-        CompFEM3Com.CalcRes += CompFEM3Com.Cr & ac
-        ac = "変数項目、  最大値、        節点番号"
-        SwK.WriteLine(ac)
-        CompFEM3Com.CalcRes += CompFEM3Com.Cr & ac
         For jj = 1 To 6
             Select Case jj
                 Case 1
@@ -2907,7 +2902,6 @@ Public Class CompFEM3Cal5
                             ac = Space(12 - Len(s1))
                             ds &= s1 & "," & ac
                             ds &= Str(KPfmin(jj))
-                            SwK.WriteLine(ds)
                             SwK.WriteLine(ds)
                             If jj = 0 Or jj > 6 Then CompFEM3Com.CalcRes += CompFEM3Com.Cr & ds
                         End If

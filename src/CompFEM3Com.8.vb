@@ -731,4 +731,45 @@ Partial Module CompFEM3Com
         '
     End Sub
 
+    ''' <summary>
+    ''' Sets the calculation globals from the settings of CompFEM3Calc and CompFEM3CalB: the band
+    ''' solver CompFEM3Cal4 (KindSolver 1) or else the skyline solver CompFEM3Cal5 (0); for large
+    ''' deformation up to nk passes until the change ratio falls below eps, else one pass.
+    ''' </summary>
+    Public Sub CalcSet(ByVal band As Boolean, ByVal large As Boolean, ByVal nk As String, ByVal eps As String)
+        If band Then KindSolver = 1 Else KindSolver = 0
+        If large Then
+            KindDPL = 1 : NKmax = Val(nk) : EpsCalc = Val(eps)
+        Else
+            ' Tfx exists only for KindDPL > 0, and the solvers read it whenever NKmax > 1.
+            KindDPL = 0 : NKmax = 1
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Reads the data file Fm, keeps Fm and Fy in the temp file, and shows the solver form
+    ''' KindSolver chooses; its Load runs the whole analysis into Fy and closes it. kerr is -1, and
+    ''' nothing runs, when Fm is not a CompFEM3D data file or cannot be read.
+    ''' </summary>
+    Public Sub CalcRun(ByRef kerr As Integer)
+        Dim kh As Integer
+        kerr = -1
+        Try
+            Call DfileInfU(0, Fm, kh)
+            If kh <> 0 Then Exit Sub
+            Call DfileInpCU(Fm)
+        Catch
+            Exit Sub
+        End Try
+        kerr = 0
+        Call TmpFileOut()
+        If KindSolver = 1 Then
+            Dim f4 As New CompFEM3Cal4
+            f4.Show()
+        Else
+            Dim f5 As New CompFEM3Cal5
+            f5.Show()
+        End If
+    End Sub
+
 End Module

@@ -1,0 +1,75 @@
+' closed.dat holds three separate parts with closed-form answers: a 20-node cube 10×10×10 (E 1000,
+' ν 0, base face fixed, top loads Σ −100: δZ −0.01), a frame cantilever L 1000 (E 2e5, I 1e6, tip
+' Fz −1000: δZ −PL³/3EI, root moment 1e6; its tip member is pinned at the tip) and two trusses
+' between two supports with Fx 1000 at the middle (±500 in each, −500 at each support).
+Public Class CalcTests
+
+    Private Function RunCalc(band As Boolean, large As Boolean) As String()
+        Dim dat = Path.Combine(Path.GetTempPath(), "closed.dat")
+        File.Copy(DataFile("closed.dat"), dat, True)
+        Fm = dat : KindBatch = 0
+        Boxes.Clear()
+        Using f As New CompFEM3Calc
+            f.Show()
+            f.RadioButton2.Checked = band
+            f.CheckBox1.Checked = large
+            AnswerBoxes(Sub() f.Button1.PerformClick())
+        End Using
+        Return File.ReadAllLines(Fy)
+    End Function
+
+    ''' <summary>The values of the first row after head whose leading fields are keys.</summary>
+    Private Function Row(rep As String(), head As String, ParamArray keys As String()) As Double()
+        Dim i = Array.IndexOf(rep, head)
+        Do
+            i += 1
+        Loop Until rep(i).Split(","c).Take(keys.Length).Select(Function(s) s.Trim()).SequenceEqual(keys)
+        Return rep(i).Split(","c).Skip(keys.Length).Select(Function(s) Val(s)).ToArray()
+    End Function
+
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub EachSolverGivesClosedFormResults(band As Boolean)
+        Dim rep = RunCalc(band, False)
+        Assert.Equal(-0.01, Row(rep, "＊＊ 変位の出力１ ＊＊", "17")(2), 6)
+        Assert.Equal(-1.666667, Row(rep, "＊＊ 変位の出力１ ＊＊", "23")(2), 5)
+        Dim react = "＊＊ 拘束境界の節点反力 ＊＊"
+        Assert.Equal(-100 / 12, Row(rep, react, "1")(2), 4)
+        Assert.Equal({0, 0, 1000, 0, -1000000, 0}, Row(rep, react, "21"))
+        Assert.Equal(-500, Row(rep, react, "26")(0))
+        Dim bar = "＊＊ 部材要素の応力・軸力等の出力 ＊＊"
+        Assert.Equal({5, 500, 0, 0, 0, 0, 0}, Row(rep, bar, "4", "24").Take(7))
+        Assert.Equal(5, Row(rep, bar, "3", "22")(7))
+        Assert.Equal({1000000, 2, 21}, Row(rep, "＜最大値データ（部材要素の応力・軸力等）＞", "曲げＭzB max"))
+        Assert.Single(rep, "＜最大値データ（変位）＞")
+        Assert.Single(rep.Where(Function(s) s.StartsWith("軸力 min")))
+        Assert.Equal("計算確認", Boxes.Single().Split(":"c)(0))
+    End Sub
+
+    <Fact>
+    Public Sub LargeDeformationConverges()
+        Dim rep = RunCalc(False, True)
+        Assert.Equal("計算確認", Boxes.Single().Split(":"c)(0))
+        Assert.InRange(Row(rep, "大変形計算を適用", "収束計算回数")(0), 2, 9)
+        ' On the moved coordinates the cantilever tip also comes back along the axis.
+        Dim tip = Row(rep, "＊＊ 変位の出力１ ＊＊", "23")
+        Assert.Equal(-1.6667, tip(2), 3)
+        Assert.True(tip(0) < -0.001)
+    End Sub
+
+    <Fact>
+    Public Sub OtherProgramsFileIsRefused()
+        Fm = Path.Combine(Path.GetTempPath(), "other.dat")
+        File.WriteAllLines(Fm, {"プログラム名,FEM3D", "要素種類（0:六面体、1:四面体）,0"})
+        Boxes.Clear()
+        Using f As New CompFEM3Calc
+            f.Show()
+            File.Delete(Fy)
+            AnswerBoxes(Sub() f.Button1.PerformClick())
+            Assert.True(f.Visible)
+        End Using
+        Assert.Equal("ファイルエラー", Boxes.Single().Split(":"c)(0))
+        Assert.False(File.Exists(Fy))
+    End Sub
+End Class
