@@ -3,14 +3,11 @@ Public Class CompFEM3Calc
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         '計算実行
 
-        Dim err As Integer
-
         Fm = TextBox1.Text
         Fy = TextBox2.Text
         Call CalcSet(RadioButton2.Checked, CheckBox1.Checked, TextBox3.Text, TextBox4.Text)
         ' The solver form runs the whole analysis in its Load and closes itself.
-        Call CalcRun(err)
-        If err < 0 Then
+        If CalcRun() Is Nothing Then
             MsgBox("入力データファイルを読み込めません！", MsgBoxStyle.OkOnly, "ファイルエラー")
             Exit Sub
         End If

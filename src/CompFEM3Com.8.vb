@@ -748,28 +748,23 @@ Partial Module CompFEM3Com
 
     ''' <summary>
     ''' Reads the data file Fm, keeps Fm and Fy in the temp file, and shows the solver form
-    ''' KindSolver chooses; its Load runs the whole analysis into Fy and closes it. kerr is -1, and
-    ''' nothing runs, when Fm is not a CompFEM3D data file or cannot be read.
+    ''' KindSolver chooses; its Load runs the whole analysis into Fy and closes it. The form is
+    ''' returned, or Nothing, with nothing run, when Fm is not a CompFEM3D data file or cannot be read.
     ''' </summary>
-    Public Sub CalcRun(ByRef kerr As Integer)
+    Public Function CalcRun() As Form
         Dim kh As Integer
-        kerr = -1
+        Dim fs As Form
         Try
             Call DfileInfU(0, Fm, kh)
-            If kh <> 0 Then Exit Sub
+            If kh <> 0 Then Return Nothing
             Call DfileInpCU(Fm)
         Catch
-            Exit Sub
+            Return Nothing
         End Try
-        kerr = 0
         Call TmpFileOut()
-        If KindSolver = 1 Then
-            Dim f4 As New CompFEM3Cal4
-            f4.Show()
-        Else
-            Dim f5 As New CompFEM3Cal5
-            f5.Show()
-        End If
-    End Sub
+        If KindSolver = 1 Then fs = New CompFEM3Cal4 Else fs = New CompFEM3Cal5
+        fs.Show()
+        Return fs
+    End Function
 
 End Module

@@ -4,9 +4,9 @@
 ' between two supports with Fx 1000 at the middle (±500 in each, −500 at each support).
 Public Class CalcTests
 
-    Private Function RunCalc(band As Boolean, large As Boolean) As String()
-        Dim dat = Path.Combine(Path.GetTempPath(), "closed.dat")
-        File.Copy(DataFile("closed.dat"), dat, True)
+    Private Function RunCalc(band As Boolean, large As Boolean, Optional name As String = "closed.dat") As String()
+        Dim dat = Path.Combine(Path.GetTempPath(), name)
+        File.Copy(DataFile(name), dat, True)
         Fm = dat : KindBatch = 0
         Boxes.Clear()
         Using f As New CompFEM3Calc
@@ -71,5 +71,27 @@ Public Class CalcTests
         End Using
         Assert.Equal("ファイルエラー", Boxes.Single().Split(":"c)(0))
         Assert.False(File.Exists(Fy))
+    End Sub
+
+    <Fact>
+    Public Sub BatchGivesEachModelItsOwnResults()
+        Dim dir = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "batch")).FullName
+        Dim names = {"closed.dat", "model2.dat", "other.dat"}
+        File.Copy(DataFile("closed.dat"), Path.Combine(dir, names(0)), True)
+        File.Copy(DataFile("model2.dat"), Path.Combine(dir, names(1)), True)
+        File.WriteAllLines(Path.Combine(dir, names(2)), {"プログラム名,Bars3D"})
+        KindBatch = 1 : Boxes.Clear()
+        Using f As New CompFEM3CalB
+            f.Show()
+            f.ListBox1.Items.AddRange(names.Select(Function(n) Path.Combine(dir, n)).ToArray())
+            AnswerBoxes(Sub() f.Button1.PerformClick())
+        End Using
+        Assert.StartsWith("バッチ処理完了:  2 個のファイルの解析計算が終了しました。", Boxes.Single())
+        Assert.Contains("解析しなかったファイル：" & Path.Combine(dir, names(2)), Boxes.Single())
+        Dim disp = Function(rep As String()) rep.SkipWhile(Function(s) s <> "＊＊ 変位の出力１ ＊＊").TakeWhile(Function(s) Not s.StartsWith("---"))
+        For i = 0 To 1
+            Dim batch = File.ReadAllLines(Path.Combine(dir, Path.ChangeExtension(names(i), ".rep")))
+            Assert.Equal(disp(RunCalc(False, False, names(i))), disp(batch))
+        Next
     End Sub
 End Class
