@@ -32,6 +32,7 @@ Public Class CalcTests
     <InlineData(True)>
     Public Sub EachSolverGivesClosedFormResults(band As Boolean)
         Dim rep = RunCalc(band, False)
+        Assert.Contains(If(band, "＊＊＊ 計算結果（バンドマトリックス法） ＊＊＊", "＊＊＊ 計算結果（スカイライン法） ＊＊＊"), rep)
         Assert.Equal(-0.01, Row(rep, "＊＊ 変位の出力１ ＊＊", "17")(2), 6)
         Assert.Equal(-1.666667, Row(rep, "＊＊ 変位の出力１ ＊＊", "23")(2), 5)
         Dim react = "＊＊ 拘束境界の節点反力 ＊＊"
@@ -87,7 +88,7 @@ Public Class CalcTests
             AnswerBoxes(Sub() f.Button1.PerformClick())
         End Using
         Assert.StartsWith("バッチ処理完了:  2 個のファイルの解析計算が終了しました。", Boxes.Single())
-        Assert.Contains("解析しなかったファイル：" & Path.Combine(dir, names(2)), Boxes.Single())
+        Assert.Contains("解析しなかったファイル：" & Path.Combine(dir, names(2)), Boxes.Single().Replace(vbCrLf, ""))
         Dim disp = Function(rep As String()) rep.SkipWhile(Function(s) s <> "＊＊ 変位の出力１ ＊＊").TakeWhile(Function(s) Not s.StartsWith("---"))
         For i = 0 To 1
             Dim batch = File.ReadAllLines(Path.Combine(dir, Path.ChangeExtension(names(i), ".rep")))
