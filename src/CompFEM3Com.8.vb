@@ -731,4 +731,40 @@ Partial Module CompFEM3Com
         '
     End Sub
 
+    ''' <summary>
+    ''' Sets the calculation globals from the settings of CompFEM3Calc and CompFEM3CalB: the band
+    ''' solver CompFEM3Cal4 (KindSolver 1) or else the skyline solver CompFEM3Cal5 (0); for large
+    ''' deformation up to nk passes until the change ratio falls below eps, else one pass.
+    ''' </summary>
+    Public Sub CalcSet(ByVal band As Boolean, ByVal large As Boolean, ByVal nk As String, ByVal eps As String)
+        If band Then KindSolver = 1 Else KindSolver = 0
+        If large Then
+            KindDPL = 1 : NKmax = Val(nk) : EpsCalc = Val(eps)
+        Else
+            ' Tfx exists only for KindDPL > 0, and the solvers read it whenever NKmax > 1.
+            KindDPL = 0 : NKmax = 1
+        End If
+    End Sub
+
+    ''' <summary>
+    ''' Reads the data file Fm, keeps Fm and Fy in the temp file, and shows the solver form
+    ''' KindSolver chooses; its Load runs the whole analysis into Fy and closes it. The form is
+    ''' returned, or Nothing, with nothing run, when Fm is not a CompFEM3D data file or cannot be read.
+    ''' </summary>
+    Public Function CalcRun() As Form
+        Dim kh As Integer
+        Dim fs As Form
+        Try
+            Call DfileInfU(0, Fm, kh)
+            If kh <> 0 Then Return Nothing
+            Call DfileInpCU(Fm)
+        Catch
+            Return Nothing
+        End Try
+        Call TmpFileOut()
+        If KindSolver = 1 Then fs = New CompFEM3Cal4 Else fs = New CompFEM3Cal5
+        fs.Show()
+        Return fs
+    End Function
+
 End Module
