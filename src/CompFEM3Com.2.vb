@@ -50,6 +50,8 @@ Partial Module CompFEM3Com
         iC = CInt(inpstr1(1))
         inpstr1 = A1.ReadLine.Split(",")
         ii = CInt(inpstr1(1))   ' 第１軸方向
+        NboundSC = 0
+        NforceAC = 0
 
         ' When nn is 1, boundaries and forces read only the three translational components,
         ' whatever count the file gives.

@@ -147,7 +147,7 @@ Partial Module CompFEM3Com
             End If
             For k = 1 To ns2
                 nodeno1 = NNelemC(j, k)
-                kindel(nodeno1) = 1
+                If nodeno1 >= 1 And nodeno1 <= NpointC Then kindel(nodeno1) = 1
             Next k
         Next j
         For j = 1 To NpointC
@@ -173,13 +173,13 @@ Partial Module CompFEM3Com
                 ' eight corners; the other twelve positions are tested below as mid-side nodes.
                 For k = 1 To 7 Step 2
                     nodeno1 = NNelemC(j, k)
-                    If kindel(nodeno1) = 0 Then
+                    If nodeno1 >= 1 AndAlso nodeno1 <= NpointC AndAlso kindel(nodeno1) = 0 Then
                         kindel(nodeno1) = 1
                     End If
                 Next k
                 For k = 13 To 19 Step 2
                     nodeno1 = NNelemC(j, k)
-                    If kindel(nodeno1) = 0 Then
+                    If nodeno1 >= 1 AndAlso nodeno1 <= NpointC AndAlso kindel(nodeno1) = 0 Then
                         kindel(nodeno1) = 1
                     End If
                 Next k
@@ -191,7 +191,7 @@ Partial Module CompFEM3Com
             If KindEC(j) = 0 Then
                 For k = 2 To 8 Step 2
                     nodeno1 = NNelemC(j, k)
-                    If kindel(nodeno1) > 0 Then
+                    If nodeno1 >= 1 AndAlso nodeno1 <= NpointC AndAlso kindel(nodeno1) > 0 Then
                         num = num + 1
                         herr1 = "Error" + LTrim(Str(num))
                         herr(num) = herr1 + "  節点番号" + Str(nodeno1) + "が頂点と中間節点に使われています！"
@@ -203,7 +203,7 @@ Partial Module CompFEM3Com
                 Next k
                 For k = 9 To 12
                     nodeno1 = NNelemC(j, k)
-                    If kindel(nodeno1) > 0 Then
+                    If nodeno1 >= 1 AndAlso nodeno1 <= NpointC AndAlso kindel(nodeno1) > 0 Then
                         num = num + 1
                         herr1 = "Error" + LTrim(Str(num))
                         herr(num) = herr1 + "  節点番号" + Str(nodeno1) + "が頂点と中間節点に使われています！"
@@ -215,7 +215,7 @@ Partial Module CompFEM3Com
                 Next k
                 For k = 14 To 20 Step 2
                     nodeno1 = NNelemC(j, k)
-                    If kindel(nodeno1) > 0 Then
+                    If nodeno1 >= 1 AndAlso nodeno1 <= NpointC AndAlso kindel(nodeno1) > 0 Then
                         num = num + 1
                         herr1 = "Error" + LTrim(Str(num))
                         herr(num) = herr1 + "  節点番号" + Str(nodeno1) + "が頂点と中間節点に使われています！"
@@ -342,7 +342,7 @@ Partial Module CompFEM3Com
                     End If
 
                 Else
-                    If KSelem(nodeno1, m) > 0 Then
+                    If nodeno1 >= 1 AndAlso nodeno1 <= NelemC AndAlso KSelem(nodeno1, m) > 0 Then
                         num = num + 1
                         herr1 = "Error" + LTrim(Str(num))
                         herr1 = herr1 + "  面拘束番号" + Str(j) + "で"
@@ -509,7 +509,7 @@ Partial Module CompFEM3Com
 
                 ' The face number and internal-face tests apply only to kind-0 elements; for other
                 ' kinds the face number is not checked.
-                If KindEC(nodeno1) = 0 Then
+                If nodeno1 >= 1 AndAlso nodeno1 <= NelemC AndAlso KindEC(nodeno1) = 0 Then
                     If m < 1 Or m > klast Then
                         num = num + 1
                         herr1 = "Error" + LTrim(Str(num))

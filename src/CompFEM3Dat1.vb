@@ -92,6 +92,9 @@ Public Class CompFEM3Dat1
         'データ取り込み
         ReDim CompFEM3Com.NNelemC(CompFEM3Com.NelemC, 20)
         ReDim CompFEM3Com.NumMatC(CompFEM3Com.NelemC)
+        ReDim Preserve CompFEM3Com.KindEC(CompFEM3Com.NelemC)
+        ReDim Preserve CompFEM3Com.AngleYBarC(CompFEM3Com.NelemC)
+        ReDim CompFEM3Com.CosYBar(CompFEM3Com.NelemC, 3)
         'データ移し変え
         For i = 1 To Nelemb
             CompFEM3Com.NumMatC(i) = Numa(i)

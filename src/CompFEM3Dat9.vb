@@ -161,6 +161,7 @@ Public Class CompFEM3Dat9
         ReDim CompFEM3Com.KindEC(CompFEM3Com.NelemC), CompFEM3Com.NNelemC(CompFEM3Com.NelemC, 20), _
         CompFEM3Com.NumMatC(CompFEM3Com.NelemC), _
         CompFEM3Com.AngleYBarC(CompFEM3Com.NelemC), CompFEM3Com.DataMatC(CompFEM3Com.NmatC, CompFEM3Com.MpropC)
+        ReDim CompFEM3Com.CosYBar(CompFEM3Com.NelemC, 3)
 
         'ベースデータの作成
         For i = 1 To Nelem1
