@@ -10,7 +10,7 @@ Public Class DataEntryTests
         Dim f2 = Application.OpenForms.OfType(Of CompFEM3Dat2)().Single()
         Try
             Assert.Equal(" 4", f2.DataGrid1(0, 3).Value)
-            Assert.Equal(" 2", f2.DataGrid1(2, 2).Value)
+            Assert.Equal(" 1", f2.DataGrid1(1, 2).Value)
         Finally
             f2.Close()
         End Try
@@ -53,7 +53,7 @@ Public Class DataEntryTests
         Boxes.Clear()
         Dim num As Integer
         AnswerBoxes(Sub() DataCheck(1, num))
-        Assert.True(num > 0)
+        Assert.Equal(3, num)
         Assert.Contains(Boxes, Function(b) b.Contains("節点番号 99は定義されていません"))
     End Sub
 
