@@ -731,4 +731,93 @@ Partial Module CompFEM3Com
         '
     End Sub
 
+    Public KindCylinder As Integer
+    Public Ac As Single
+    Public Bc As Single
+    Public KAxis(3) As Integer
+    Public Rrange(2) As Single
+    Public Xrange(2) As Single
+    Public Yrange(2) As Single
+    Public Zrange(2) As Single
+    ''' <summary>
+    ''' The caller must pass ic = 0. The result is -1 when any enabled range has its lower bound
+    ''' above its upper bound, and -2 when no condition is enabled. Equal bounds are accepted.
+    ''' </summary>
+    Public Sub CondCheck(ByRef ic As Integer)
+        If KAxis(1) > 0 Then
+            ic = 1
+            If Xrange(1) > Xrange(2) Then
+                ic = -1
+                Exit Sub
+            End If
+        End If
+        If KAxis(2) > 0 Then
+            ic = 1
+            If Yrange(1) > Yrange(2) Then
+                ic = -1
+                Exit Sub
+            End If
+        End If
+        If KAxis(3) > 0 Then
+            ic = 1
+            If Zrange(1) > Zrange(2) Then
+                ic = -1
+                Exit Sub
+            End If
+        End If
+        If KindCylinder > 0 Then
+            ic = 1
+            If Rrange(1) > Rrange(2) Then
+                ic = -1
+                Exit Sub
+            End If
+        End If
+        If ic = 0 Then ic = -2
+    End Sub
+    ''' <summary>
+    ''' The enabled conditions are combined with AND. Each range includes both of its ends.
+    ''' </summary>
+    Public Sub CondCheck2(ByRef ic As Integer, ByVal xb As Single, ByVal yb As Single, ByVal zb As Single)
+        Dim xc, yc As Single
+        '------------------------------------------
+        If KAxis(1) > 0 Then
+            If xb < Xrange(1) Or xb > Xrange(2) Then
+                ic = 1
+                Exit Sub
+            End If
+        End If
+        If KAxis(2) > 0 Then
+            If yb < Yrange(1) Or yb > Yrange(2) Then
+                ic = 1
+                Exit Sub
+            End If
+        End If
+        If KAxis(3) > 0 Then
+            If zb < Zrange(1) Or zb > Zrange(2) Then
+                ic = 1
+                Exit Sub
+            End If
+        End If
+        If KindCylinder > 0 Then
+            Select Case KindCylinder
+                Case 1
+                    xc = xb - Ac
+                    yc = yb - Bc
+                Case 2
+                    xc = yb - Ac
+                    yc = zb - Bc
+                ' This case pairs Z with A and X with B, to match the third equation shown on the
+                ' form.
+                Case 3
+                    xc = zb - Ac
+                    yc = xb - Bc
+            End Select
+            ' This is the distance from the cylinder axis. For example, with case 1, A = 0, B = 0
+            ' and the point (3, 4, z), sc = 5, so the point is inside the shell when Rrange(1) <=
+            ' 5 <= Rrange(2).
+            Dim sc As Single = Math.Sqrt(CSng(xc * xc + yc * yc))
+            If sc < Rrange(1) Or sc > Rrange(2) Then ic = 1
+        End If
+    End Sub
+
 End Module
