@@ -241,6 +241,32 @@ Public Class CompFEM3Menu
 
     End Sub
 
+    Private Sub MenuFile11_Click(ByVal sender As System.Object, _
+                                ByVal e As System.EventArgs) _
+                                Handles MenuFile11.Click
+        If NelemC < 1 Or NpointC < 1 Then
+            MsgBox("構造データが入力されていません！", MsgBoxStyle.OkOnly, "データエラー")
+            Exit Sub
+        End If
+        Dim st As String = InputBox("削除する要素番号を入力してください（複数はカンマ区切り）", "要素の削除")
+        If st = "" Then Exit Sub
+        ' Every number is checked before anything is deleted, so a wrong one changes nothing.
+        ReDim Kdel(NelemC)
+        Ndel = 0
+        For Each s As String In st.Split(CChar(","))
+            Dim ie As Integer = CInt(Val(s))
+            If ie < 1 Or ie > NelemC Then
+                MsgBox("要素番号" & Str(ie) & "はありません！", MsgBoxStyle.OkOnly, "データエラー")
+                Exit Sub
+            End If
+            If Kdel(ie) = 0 Then Ndel = Ndel + 1
+            Kdel(ie) = 1
+        Next
+        ElemDelete()
+        KdataChange = 1
+        MsgBox(Str(Ndel) & "個の要素を削除しました。要素数" & Str(NelemC) & "、節点数" & Str(NpointC), MsgBoxStyle.OkOnly, "要素の削除")
+    End Sub
+
     Private Sub UseFileA1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles UseFileA1.Click
         UFileAOpen(1)
     End Sub
