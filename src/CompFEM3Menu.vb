@@ -248,7 +248,7 @@ Public Class CompFEM3Menu
             MsgBox("構造データが入力されていません！", MsgBoxStyle.OkOnly, "データエラー")
             Exit Sub
         End If
-        Dim st As String = InputBox("削除する要素番号を入力してください（複数はカンマ区切り）", "要素の削除")
+        Dim st As String = InputBox("削除する要素番号（複数はカンマ区切り）", "要素の削除")
         If st = "" Then Exit Sub
         ' Every number is checked before anything is deleted, so a wrong one changes nothing.
         ReDim Kdel(NelemC)
