@@ -145,11 +145,13 @@ Public Class CompFEM3Post
             End If
         Next
 
+        ' A group whose maximum is 0 holds only zeros and keeps n1 = nx = 0; RoundPrep would never
+        ' end on it.
         tot = tst(1) * k
-        Call RoundPrep(n1(1), nx(1), tot)
+        If tot > 0 Then Call RoundPrep(n1(1), nx(1), tot)
 
         tot = tst(2) * k
-        Call RoundPrep(n1(2), nx(2), tot)
+        If tot > 0 Then Call RoundPrep(n1(2), nx(2), tot)
 
 
         Do
@@ -201,7 +203,7 @@ Public Class CompFEM3Post
 
         For id = 3 To 5
             tot = tst(id) * k
-            Call RoundPrep(n1(id), nx(id), tot)
+            If tot > 0 Then Call RoundPrep(n1(id), nx(id), tot)
         Next
 
         ' The FileOk handler sets KfileOK to 1, so it stays 0 when the dialog is cancelled and
@@ -221,7 +223,22 @@ Public Class CompFEM3Post
             ' The rounded copy is built in a buffer file first because the save dialog defaults to
             ' Fy, and ResFileMakeU reads Fy while it writes. The target file is replaced only
             ' after the buffer has been closed.
-            file = DirOpen & "ResFileBuf.dat"
+            file = DirOpen & "\ResFileBuf.dat"
+
+            ' Row counts of the sections: n nodes with six unknowns (rotations), j = 2 rows per
+            ' member, kak nodes of solid elements (nodal stresses).
+            Call NvarPDSet()
+            n = 0
+            For id = 1 To NpointC
+                If NvarP(id) = 6 Then n = n + 1
+            Next
+            j = 0
+            For id = 1 To NelemC
+                If KindEC(id) > 0 Then j = j + 2
+            Next
+            Dim kbuf(NpointC) As Integer
+            Call NodeCount(kak, kbuf)
+
             Call ResFileMakeU(Fy, file, n, j, nbroke, kak, n1, nx)
 
             If IO.File.Exists(sbuf) Then
@@ -262,6 +279,7 @@ Public Class CompFEM3Post
         Loop Until sbuf = "＊＊ 変位の出力１ ＊＊"
 
         sbuf = f0.ReadLine()
+        f1.WriteLine(sbuf)
 
 
         For i = 1 To NpointC
@@ -294,7 +312,7 @@ Public Class CompFEM3Post
         For i = 1 To np2
             sbuf = f0.ReadLine()
             s = sbuf.Split(",")
-            sbuf = Str(i)
+            sbuf = s(0)
 
             For jd = 1 To 3
                 val = s(jd)
@@ -316,7 +334,7 @@ Public Class CompFEM3Post
         For i = 1 To nps
             sbuf = f0.ReadLine()
             s = sbuf.Split(",")
-            sbuf = Str(i)
+            sbuf = s(0)
 
             For jd = 1 To 10
                 val = s(jd)
@@ -497,7 +515,9 @@ Public Class CompFEM3Post
             sbuf0 = Space(16 - Len(spc))
             sbuf = sbuf & spc & "," & sbuf0
             spc = s(2)
-            sbuf0 = Space(12 - Len(spc))
+            nx2 = 12 - Len(spc)
+            If nx2 < 0 Then nx2 = 0
+            sbuf0 = Space(nx2)
             sbuf = sbuf & spc & "," & sbuf0
             sbuf = sbuf & s(3)
 
