@@ -662,7 +662,7 @@ Public Class CompFEM3Draw2
     End Sub
     Private Sub EDatStoreS(ByRef kh As Integer) '要素既設データの一括格納
         Dim ip As Integer, i As Integer
-        Dim knd As Integer, NM As Integer
+        Dim NM As Integer
         kh = 0 : ip = 0
         ' EDatDispS builds the one column 材料番号, so the material is read from column 0.
         NM = Val(Dtx.Rows(0)(0))
