@@ -30,11 +30,23 @@ Public Class AnalDat6
             If kh <> 0 Then Exit Sub
         Else
             ' バックアップファイル作成: the old file is kept under the same name with .bak.
-            If Koption(1) > 0 And IO.File.Exists(sbuf) Then
-                Call FileName(sbuf, ss)
-                IO.File.Copy(sbuf, ss & ".bak", True)
+            ' A file that cannot be written leaves Fm and the recent list as they were.
+            err = 0
+            Try
+                If Koption(1) > 0 And IO.File.Exists(sbuf) Then
+                    Call FileName(sbuf, ss)
+                    IO.File.Copy(sbuf, ss & ".bak", True)
+                End If
+                Call DfileOutCU(sbuf)
+            Catch ex As Exception
+                err = -1
+            End Try
+
+            If err < 0 Then
+                ss = "出力データファイルに書き込めません！"
+                MsgBox(ss, MsgBoxStyle.OkOnly, "ファイルエラー")
+                Exit Sub
             End If
-            Call DfileOutCU(sbuf)
         End If
 
         Fm = sbuf

@@ -39,5 +39,10 @@ Public Class AnalDat6Tests
         Assert.Equal(DataFile("model1.dat"), Fm)
         Assert.Equal(n, NpointC)
         Assert.Contains(Boxes, Function(b) b.Contains("データファイルが違います"))
+        ' An empty name cannot be written: the save is refused and Fm stays.
+        Boxes.Clear()
+        RunForm(1, "")
+        Assert.Equal(DataFile("model1.dat"), Fm)
+        Assert.Contains(Boxes, Function(b) b.StartsWith("ファイルエラー"))
     End Sub
 End Class
