@@ -3145,7 +3145,7 @@ Public Class CompFEM3Cal4
                                 For L = 1 To 3
                                     JL = N1 + L
                                     M = Lcomp(JL)
-                                    If M > 0 Then Tk(M, N - M + 1) = Tk(M, N - M + 1) + Fbuf(K) * Cosb(L)
+                                    If M > 0 Then Tk(N, M - N + 1) = Tk(N, M - N + 1) + Fbuf(K) * Cosb(L)
                                 Next
                             End If
                         End If

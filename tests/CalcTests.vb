@@ -48,6 +48,17 @@ Public Class CalcTests
         Assert.Equal("計算確認", Boxes.Single().Split(":"c)(0))
     End Sub
 
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub SpringJoinsNodesWhoseUnknownsComeInEitherOrder(band As Boolean)
+        ' spring2.dat: a truss EA/L 1000 from fixed node 1 to node 2 and a spring k 1000 from node 3
+        ' back to node 2, whose unknowns come first; Fx 10 at node 3.
+        Dim rep = RunCalc(band, False, "spring2.dat")
+        Assert.Equal(0.01, Row(rep, "＊＊ 変位の出力１ ＊＊", "2")(0), 6)
+        Assert.Equal(0.02, Row(rep, "＊＊ 変位の出力１ ＊＊", "3")(0), 6)
+    End Sub
+
     <Fact>
     Public Sub LargeDeformationConverges()
         Dim rep = RunCalc(False, True)
