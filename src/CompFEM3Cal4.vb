@@ -51,7 +51,7 @@ Public Class CompFEM3Cal4
     ''' </summary>
     Private Sub BForceCalc()
         Dim CbuK As String
-        Dim I, L, M, N, E, Ne, K, II, JJ, KK, MS, NS, [IS] As Integer
+        Dim I, L, M, N, E, Ne, K, II, JJ, KK, MS, NS, [IS], KM As Integer
         Dim NSUM As Single
         Dim EE, RNU As Double
         Dim Ebuf(6), BuK(60), Zbuf(60) As Single
@@ -101,7 +101,7 @@ Public Class CompFEM3Cal4
                         Next
                     Next
                     If KindEC(N) = 0 Then
-                        ElemMatrix2(N, KK, EE, RNU, Zbuf)
+                        ElemMatrix2(N, KM, EE, RNU, Zbuf)
                         ' ElemMatrix2 fills only the upper triangle of solid matrices, so it is
                         ' mirrored before the full product.
                         For I = 2 To 60
@@ -1022,7 +1022,7 @@ Public Class CompFEM3Cal4
     ''' <summary>
     ''' Loads given by coordinates. ElemFA finds the solid element Ne holding the point, and the
     ''' force is spread to its 20 nodes by Shape, which must then hold that point's shape values. Ne
-    ''' = 0 means the point lies outside the model.
+    ''' = 0 means the point lies outside the model, which ends the program.
     ''' </summary>
     Private Sub FALoadSet(ByVal nx As Integer)
         Dim K, M, I, N, L, Ne, Le As Integer
@@ -1041,7 +1041,7 @@ Public Class CompFEM3Cal4
             ElemFA(Ne, Pa, Pb, Pc, Ra, Rb, Rc)
             If Ne = 0 Then
                 MsgBox("座標位置荷重の座標が構造外にあります！", MsgBoxStyle.OkOnly, "データエラー")
-                Close()
+                End
             End If
             '
             For M = 1 To 20
@@ -2312,7 +2312,10 @@ Public Class CompFEM3Cal4
                 ' passes, and both the block boundary step and Solver2D read them.
                 Tf(I) = 0
             Next
-            '
+            ' GLoadSet adds to the member end terms, so they are cleared before each pass
+            ' rebuilds the loads. Otherwise self-weight would count once per pass.
+            ReDim BarForce(NelemC, 2), BarYShear(NelemC, 2), BarZShear(NelemC, 2)
+            ReDim BarYMoment(NelemC, 2), BarZMoment(NelemC, 2)
             Call LoadSet2(Nxb)
 
             '
@@ -2463,7 +2466,7 @@ Public Class CompFEM3Cal4
             Application.DoEvents()
             '
         Next Kbase
-        GG.Dispose()
+        GG.Dispose() : Myfont.Dispose() : Newbrush.Dispose()
     End Sub
     ''' <summary>
     ''' Uses one band array (NDmatrix = 1) if 8 bytes × Neff × mb plus a 5% margin fits in Zalem;
@@ -2517,15 +2520,15 @@ Public Class CompFEM3Cal4
                 M = 1
             End If
             If M = 0 Then
-                ' The window holds NxF rows plus mb − 1 overlap rows; the Try catches a failed
-                ' allocation.
+                ' The window holds NxF rows plus mb − 1 overlap rows; a failed allocation ends the
+                ' program, as a band too wide does above.
                 Try
                     ReDim Tk(NxF + mb - 1, mb)
                 Catch
                     MsgBox("ＦＥＭ行列の分割メモリーがオーバーしました！" + vbCrLf _
                            + "自動分割の分割数" + LTrim(Str(NDmatrix)) + "では不足です。", _
                            MsgBoxStyle.OkOnly, "メモリーエラー")
-                    Me.Close()
+                    End
                 End Try
             Else
                 '
@@ -2533,7 +2536,7 @@ Public Class CompFEM3Cal4
                 MsgBox("ＦＥＭ行列分割数が大きすぎます！" + _
                        vbCrLf + "自動分割の分割数" + LTrim(Str(NDmatrix)) + _
                        "を" + Str(NX) + "以下にできません。", MsgBoxStyle.OkOnly, "計算条件エラー")
-                Me.Close()
+                End
             End If
 
             '
@@ -2849,8 +2852,8 @@ Public Class CompFEM3Cal4
     ''' Forward elimination of the symmetric band in Tk. Each pivot row is scaled into Ua and
     ''' Tf(KBase) is divided by the pivot, but the Tk row keeps its unscaled values, which Solver2
     ''' relies on when it divides by Tk(K, 1). Because only the upper half is stored, the multiplier
-    ''' for row K3 is Tk(KBase, J), the mirror of the entry below the pivot. The loop stops at Neff
-    ''' − 1, so the caller still divides Tf(Neff) by its pivot.
+    ''' for row K3 is Tk(KBase, J), the mirror of the entry below the pivot. The last row, which
+    ''' eliminates nothing, only has Tf(Neff) divided by its pivot.
     ''' </summary>
     Private Sub Solver1(ByVal mb As Integer)
         Dim Cbuf, crem As String
@@ -2871,17 +2874,17 @@ Public Class CompFEM3Cal4
         Application.DoEvents()
 
         N = 0
-        For KBase = 1 To Neff - 1
+        For KBase = 1 To Neff
             L = mb
             If KBase + mb - 1 > Neff Then L = Neff - KBase + 1
             Ep = Tk(KBase, 1)
-            ' A zero pivot halts at Stop, then reports the row and closes the form.
+            ' A zero pivot (a singular stiffness) reports the row and ends the program, as the
+            ' skyline solver does.
             If Ep = 0 Then
-                Stop
                 Cbuf = "pivotvalue=0 AT k=" + Str(KBase)
                 Cbuf = Cbuf + vbCrLf + "計算を終了させます！"
                 MsgBox(Cbuf, MsgBoxStyle.OkOnly, "計算エラー")
-                Me.Close()
+                End
             End If
             For K = 2 To L
                 Ua(K) = Tk(KBase, K) / Ep
@@ -3006,7 +3009,7 @@ Public Class CompFEM3Cal4
             End If
         Next IW
         '
-        GG.Dispose()
+        GG.Dispose() : Myfont.Dispose() : Newbrush.Dispose()
         '
     End Sub
     ''' <summary>
@@ -3074,7 +3077,7 @@ Public Class CompFEM3Cal4
             Tf(K) = Tf(K) - Ep / Tk(KB, 1)
         Next
         '
-        GG.Dispose()
+        GG.Dispose() : Myfont.Dispose() : Newbrush.Dispose()
         '
     End Sub
     ''' <summary>
@@ -3438,9 +3441,9 @@ Public Class CompFEM3Cal4
         '
         SwK.WriteLine(Cbuf)
         '
-        If ip = 1 Then
-            ' The first node seeds σmax and σmin regardless of sign. Every other item keeps the
-            ' signed value of largest magnitude, starting from 0.
+        If KStMax(7) = 0 Then
+            ' The first node printed seeds σmax and σmin regardless of sign. Every other item
+            ' keeps the signed value of largest magnitude, starting from 0.
             IC = 1
         Else
             IC = 0
@@ -3609,9 +3612,6 @@ Public Class CompFEM3Cal4
                 Next
                 '
                 Call Solver1(Mb)
-                ' Solver1 never scales the last row, so this division completes forward
-                ' elimination before back-substitution.
-                Tf(Neff) = Tf(Neff) / Tk(Neff, 1)
                 Application.DoEvents()
                 Call Solver2(Mb)
 
