@@ -1103,6 +1103,7 @@ Public Class CompFEM3Cal5
             If Ie = 0 Then
                 MsgBox("座標位置荷重の座標が構造外にあります！", , "データエラー")
                 Me.Close()
+                Exit Sub
             End If
             '
             ' 節点数に関するｄｏ再帰
@@ -3645,6 +3646,8 @@ Public Class CompFEM3Cal5
             Call CompFEM3Com.CosCalc()
             '   荷重の設定
             Call LoadSet()
+            ' A data error in LoadSet has closed the form, which ends the run.
+            If IsDisposed Then SwK.Close() : g.Dispose() : Exit Sub
 
             ' Kr = 0 makes the first solid rebuild D.
             Mx = 0 : Kr = 0

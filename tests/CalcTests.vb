@@ -4,9 +4,9 @@
 ' between two supports with Fx 1000 at the middle (±500 in each, −500 at each support).
 Public Class CalcTests
 
-    Private Function RunCalc(band As Boolean, large As Boolean, Optional name As String = "closed.dat") As String()
+    Private Function RunCalc(band As Boolean, large As Boolean, Optional name As String = "closed.dat", Optional lines As String() = Nothing) As String()
         Dim dat = Path.Combine(Path.GetTempPath(), name)
-        File.Copy(DataFile(name), dat, True)
+        If lines Is Nothing Then File.Copy(DataFile(name), dat, True) Else File.WriteAllLines(dat, lines)
         Fm = dat : KindBatch = 0
         Boxes.Clear()
         Using f As New CompFEM3Calc
@@ -72,6 +72,16 @@ Public Class CalcTests
         End Using
         Assert.Equal("ファイルエラー", Boxes.Single().Split(":"c)(0))
         Assert.False(File.Exists(Fy))
+    End Sub
+
+    <Fact>
+    Public Sub CoordinateLoadOutsideTheModelStopsTheRun()
+        Dim dat = File.ReadAllLines(DataFile("closed.dat")).Select(Function(s) s.Replace("座標位置荷重数, 0", "座標位置荷重数, 1"))
+        Dim rep = RunCalc(False, False, "outside.dat", dat.Concat({"-", "座標位置荷重", "1, 50, 50, 50, 0, 0, -1"}).ToArray())
+        Assert.Equal("データエラー", Boxes.Single().Split(":"c)(0))
+        ' The run stops there: the result file is closed after its heading, with no results.
+        Assert.Contains("＜＜複合３次元構造解析の計算結果＞＞", rep)
+        Assert.DoesNotContain("＊＊ 変位の出力１ ＊＊", rep)
     End Sub
 
     <Fact>
