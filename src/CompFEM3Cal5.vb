@@ -3216,7 +3216,7 @@ Public Class CompFEM3Cal5
                             '   同一節点内の他の自由度との関係
                             If J < 3 Then
                                 For Kx = J + 1 To 3
-                                    Ks = L + Kx - 1
+                                    Ks = L + Kx - J
                                     Jp = CompFEM3Com.Lcomp(Ks)
                                     If Jp > 0 Then
                                         M = Idiag(Jp) - Jp + Ip

@@ -48,6 +48,17 @@ Public Class CalcTests
         Assert.Equal("計算確認", Boxes.Single().Split(":"c)(0))
     End Sub
 
+    ' spring.dat: node 2 at (0, 3, 4), held in X, on a truss (EA/L 200) and a spring (100) along (0, 0.6,
+    ' 0.8) from fixed node 1, with ground springs 50 in Y and Z: K = [[158, 144], [144, 242]], Fy 175.
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub InclinedSpringGivesClosedFormResults(band As Boolean)
+        Dim d = Row(RunCalc(band, False, "spring.dat"), "＊＊ 変位の出力１ ＊＊", "2")
+        Assert.Equal(2.42, d(1), 4)
+        Assert.Equal(-1.44, d(2), 4)
+    End Sub
+
     <Fact>
     Public Sub LargeDeformationConverges()
         Dim rep = RunCalc(False, True)
