@@ -64,7 +64,7 @@ Public Class CompFEM3Cal5
         Dim I As Integer, Ib As Integer, Ie As Integer, J As Integer, K As Integer
         Dim KB As Integer, KD As Integer, KP As Integer, M As Integer, N As Integer
         Dim Nbase As Integer, Nn As Integer, Nsize As Integer, RA As Single
-        Dim Emod As Double, Rnu As Double
+        Dim Emod As Double, Rnu As Double, Kr As Integer
         '
         SwK.WriteLine("-----------------------------------------------")
         SwK.WriteLine("＊＊ 拘束境界の節点反力 ＊＊")
@@ -134,7 +134,7 @@ Public Class CompFEM3Cal5
                     If CompFEM3Com.KindEC(Ie) = 0 Then
                         ' CoeffMatrix2 fills only the upper triangle, so it is mirrored before the
                         ' full product.
-                        Call ElemMatrix2(Ie, K, Emod, Rnu, BS)
+                        Call ElemMatrix2(Ie, Kr, Emod, Rnu, BS)
                         For I = 2 To 60
                             For J = 1 To I - 1
                                 CompFEM3Com.Ek(I, J) = CompFEM3Com.Ek(J, I)
@@ -3512,10 +3512,9 @@ Public Class CompFEM3Cal5
         SwK.WriteLine([As])
         '
         '   最大応力のチェック
-        If ip = 1 Then
-            ' Node 1 seeds σmax and σmin. Other columns keep the value with the largest magnitude,
-            ' starting from the fields' prior contents. StressOut runs only for nodes with solid
-            ' elements, so without one at node 1 σmax and σmin start from their prior values.
+        If KStMax(7) = 0 Then
+            ' The first node written (KStMax(7) still 0) seeds σmax and σmin. Other columns keep the
+            ' value with the largest magnitude, starting from 0.
             By = 1
         Else
             By = 0
@@ -3529,7 +3528,7 @@ Public Class CompFEM3Cal5
                     End If
                 Case 8
                     '(σ3)
-                    '節点1のデータで初期設定
+                    '最初の節点のデータで初期設定
                     If By > 0 Or Zf(8) < StMax(8) Then
                         StMax(8) = Zf(8) : KStMax(8) = ip
                         By = 0
