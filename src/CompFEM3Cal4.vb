@@ -1022,7 +1022,7 @@ Public Class CompFEM3Cal4
     ''' <summary>
     ''' Loads given by coordinates. ElemFA finds the solid element Ne holding the point, and the
     ''' force is spread to its 20 nodes by Shape, which must then hold that point's shape values. Ne
-    ''' = 0 means the point lies outside the model, which ends the program.
+    ''' = 0 means the point lies outside the model, which closes the form and ends the run.
     ''' </summary>
     Private Sub FALoadSet(ByVal nx As Integer)
         Dim K, M, I, N, L, Ne, Le As Integer
@@ -1041,7 +1041,8 @@ Public Class CompFEM3Cal4
             ElemFA(Ne, Pa, Pb, Pc, Ra, Rb, Rc)
             If Ne = 0 Then
                 MsgBox("座標位置荷重の座標が構造外にあります！", MsgBoxStyle.OkOnly, "データエラー")
-                End
+                Close()
+                Exit Sub
             End If
             '
             For M = 1 To 20
@@ -2317,6 +2318,7 @@ Public Class CompFEM3Cal4
             ReDim BarForce(NelemC, 2), BarYShear(NelemC, 2), BarZShear(NelemC, 2)
             ReDim BarYMoment(NelemC, 2), BarZMoment(NelemC, 2)
             Call LoadSet2(Nxb)
+            If IsDisposed Then GG.Dispose() : Exit Sub
 
             '
             For IL = 1 To Kbase
@@ -3567,6 +3569,8 @@ Public Class CompFEM3Cal4
             N = 0 : K1 = 0
             If NDmatrix = 1 Then
                 Call LoadSet()
+                ' A data error in LoadSet has closed the form, which ends the run.
+                If IsDisposed Then SwK.Close() : GG.Dispose() : Exit Sub
                 Application.DoEvents()
                 I = 0
                 For Ie = 1 To NelemC
@@ -3617,6 +3621,7 @@ Public Class CompFEM3Cal4
 
             Else
                 Call MatrixCalcD(N, Mb)
+                If IsDisposed Then SwK.Close() : GG.Dispose() : Exit Sub
                 Rsum = Rsum + 0.2 * Rate
             End If
             Rsum = Rsum + 0.8 * Rate

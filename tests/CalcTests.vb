@@ -4,9 +4,9 @@
 ' between two supports with Fx 1000 at the middle (±500 in each, −500 at each support).
 Public Class CalcTests
 
-    Private Function RunCalc(band As Boolean, large As Boolean, Optional name As String = "closed.dat") As String()
+    Private Function RunCalc(band As Boolean, large As Boolean, Optional name As String = "closed.dat", Optional lines As String() = Nothing) As String()
         Dim dat = Path.Combine(Path.GetTempPath(), name)
-        File.Copy(DataFile(name), dat, True)
+        If lines Is Nothing Then File.Copy(DataFile(name), dat, True) Else File.WriteAllLines(dat, lines)
         Fm = dat : KindBatch = 0
         Boxes.Clear()
         Using f As New CompFEM3Calc
@@ -48,12 +48,17 @@ Public Class CalcTests
         Assert.Equal("計算確認", Boxes.Single().Split(":"c)(0))
     End Sub
 
+    ' spring.dat: node 2 at (0, 3, 4), held in X, on a truss (EA/L 200) and a spring (100) along (0, 0.6,
+    ' 0.8) from fixed node 1, with ground springs 50 in Y and Z: K = [[158, 144], [144, 242]], Fy 175.
+    ' spring2.dat: a truss EA/L 1000 from fixed node 1 to node 2 and a spring k 1000 from node 3
+    ' back to node 2, whose unknowns come first; Fx 10 at node 3.
     <Theory>
     <InlineData(False)>
     <InlineData(True)>
-    Public Sub SpringJoinsNodesWhoseUnknownsComeInEitherOrder(band As Boolean)
-        ' spring2.dat: a truss EA/L 1000 from fixed node 1 to node 2 and a spring k 1000 from node 3
-        ' back to node 2, whose unknowns come first; Fx 10 at node 3.
+    Public Sub SpringsGiveClosedFormResults(band As Boolean)
+        Dim d = Row(RunCalc(band, False, "spring.dat"), "＊＊ 変位の出力１ ＊＊", "2")
+        Assert.Equal(2.42, d(1), 4)
+        Assert.Equal(-1.44, d(2), 4)
         Dim rep = RunCalc(band, False, "spring2.dat")
         Assert.Equal(0.01, Row(rep, "＊＊ 変位の出力１ ＊＊", "2")(0), 6)
         Assert.Equal(0.02, Row(rep, "＊＊ 変位の出力１ ＊＊", "3")(0), 6)
@@ -83,6 +88,18 @@ Public Class CalcTests
         End Using
         Assert.Equal("ファイルエラー", Boxes.Single().Split(":"c)(0))
         Assert.False(File.Exists(Fy))
+    End Sub
+
+    <Theory>
+    <InlineData(False)>
+    <InlineData(True)>
+    Public Sub CoordinateLoadOutsideTheModelStopsTheRun(band As Boolean)
+        Dim dat = File.ReadAllLines(DataFile("closed.dat")).Select(Function(s) s.Replace("座標位置荷重数, 0", "座標位置荷重数, 1"))
+        Dim rep = RunCalc(band, False, "outside.dat", dat.Concat({"-", "座標位置荷重", "1, 50, 50, 50, 0, 0, -1"}).ToArray())
+        Assert.Equal("データエラー", Boxes.Single().Split(":"c)(0))
+        ' The run stops there: the result file is closed after its heading, with no results.
+        Assert.Contains("＜＜複合３次元構造解析の計算結果＞＞", rep)
+        Assert.DoesNotContain("＊＊ 変位の出力１ ＊＊", rep)
     End Sub
 
     <Fact>
