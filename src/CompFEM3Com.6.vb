@@ -969,7 +969,7 @@ nextns:
             GoTo nextes
 
 LineCheck:
-            For k = 1 To 20
+            For k = 1 To 2
                 kp = NNelemC(ke, k)
                 If KAppPoint(kp) <> 0 Then GoTo 20
                 ch = Xscreen(kp) - Xmouse(1)

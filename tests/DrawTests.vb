@@ -68,4 +68,18 @@ Public Class DrawTests
         Assert.Equal(1, NforceC)
         Assert.Equal({10.0F, 0.0F, -5.0F}, {ForceC(1, 1), ForceC(1, 2), ForceC(1, 3)})
     End Sub
+
+    <Fact>
+    Public Sub BoxAroundNoNodePicksNothing()
+        DfileInpCU(DataFile("model1.dat"))
+        Elem3DPrep()
+        Using f As New CompFEM3Draw
+            f.Show()
+            ' Screen units: a small box around the point (0, 0), above the picture of model1.
+            Xmouse(1) = -0.05 : Xmouse(2) = 0.05 : Ymouse(1) = 0.05 : Ymouse(2) = -0.05
+            Dim nd As Integer
+            PointSearch(nd)
+            Assert.Equal(0, nd)
+        End Using
+    End Sub
 End Class
