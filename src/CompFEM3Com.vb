@@ -453,25 +453,25 @@ Label_100:
     ''' <summary>
     ''' Skips lines up to the exact marker line, then one more line, then reads NpointC lines. Comma
     ''' fields 1 to 3 become columns 1 to 3 of tfbuf, and field 0 is not read. CSng parses with the
-    ''' current culture's number format.
+    ''' current culture's number format. A file without the marker line throws at its end.
     ''' </summary>
     Public Sub CfileDispU(ByVal fxx As String, ByRef tfbuf(,) As Single)
         Dim i, k As Integer, fm1, buf As String
         Dim bufst() As String
-        Dim gr As New System.IO.StreamReader(fxx)
-        Do
+        Using gr As New System.IO.StreamReader(fxx)
+            Do
+                fm1 = gr.ReadLine
+            Loop Until fm1 Is Nothing OrElse fm1 = "＊＊ 変位の出力１ ＊＊"
             fm1 = gr.ReadLine
-        Loop Until fm1 = "＊＊ 変位の出力１ ＊＊"
-        fm1 = gr.ReadLine
-        For i = 1 To NpointC
-            fm1 = gr.ReadLine
-            buf = fm1
-            bufst = buf.Split(","c)
-            For k = 1 To 3
-                tfbuf(i, k) = CSng(bufst(k))
-            Next k
-        Next i
-        gr.Close()
+            For i = 1 To NpointC
+                fm1 = gr.ReadLine
+                buf = fm1
+                bufst = buf.Split(","c)
+                For k = 1 To 3
+                    tfbuf(i, k) = CSng(bufst(k))
+                Next k
+            Next i
+        End Using
     End Sub
     ''' <summary>
     ''' A palette of 24 colours that repeats: kb 1 and kb 25 both give Black. For kb of 0 or less

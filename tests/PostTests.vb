@@ -45,4 +45,12 @@ Public Class PostTests
         RunPost(5, DataFile("model1.rep"), DialogResult.No)
         Assert.Contains("δX,        2.502139E-05,       27", Boxes.Single())
     End Sub
+
+    <Fact>
+    Public Sub FileWithoutDisplacementsIsNotReadForever()
+        DfileInpCU(DataFile("model1.dat"))
+        Dim t(NpointC, 3) As Single
+        Dim read = Threading.Tasks.Task.Run(Sub() CfileDispU(DataFile("model1.dat"), t))
+        Assert.Throws(Of AggregateException)(Function() read.Wait(10000))
+    End Sub
 End Class
