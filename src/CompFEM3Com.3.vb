@@ -691,58 +691,58 @@ Partial Module CompFEM3Com
         Dim hstr, msg As String
         Dim s() As String
         Dim mtype, etype As Integer
-        Dim fs As StreamReader
 
         kh = 0
-        fs = New StreamReader(fxx)
-        hstr = fs.ReadLine
-        ' Fields are comma separated: s(0) is the label and s(1) the value.
-        s = hstr.Split(","c)
-        If s(0) = ("プログラム名") Then
-            If s(1) = "CompFEM3D" Then
-                kh = 0
-            ElseIf s(1) = "FEM3D" Then
-                kh = 1
-            ElseIf s(1) = "Bars3D" Then
-                kh = 2
-            Else
-                kh = -1
-            End If
-
-        Else
-            kh = -1
-
-        End If
-
-        ' A FEM3D file is accepted only if its second line gives element type 0 or lacks that
-        ' label; a positive type makes kh -1.
-        If kh = 1 Then
+        Using fs As New StreamReader(fxx)
             hstr = fs.ReadLine
-            s = hstr.Split(","c)
-            If s(0) = "要素種類（0:六面体、1:四面体）" Then
-                etype = CInt(s(1))
+            ' Fields are comma separated: s(0) is the label and s(1) the value. A comma is
+            ' added, so an empty file or a first line without one still has an s(1) and gets kh -1.
+            s = (hstr & ",").Split(","c)
+            If s(0) = ("プログラム名") Then
+                If s(1) = "CompFEM3D" Then
+                    kh = 0
+                ElseIf s(1) = "FEM3D" Then
+                    kh = 1
+                ElseIf s(1) = "Bars3D" Then
+                    kh = 2
+                Else
+                    kh = -1
+                End If
+
             Else
-                etype = 0
-            End If
-            If etype > 0 Then
                 kh = -1
+
             End If
 
-        End If
+            ' A FEM3D file is accepted only if its second line gives element type 0 or lacks that
+            ' label; a positive type makes kh -1.
+            If kh = 1 Then
+                hstr = fs.ReadLine
+                s = hstr.Split(","c)
+                If s(0) = "要素種類（0:六面体、1:四面体）" Then
+                    etype = CInt(s(1))
+                Else
+                    etype = 0
+                End If
+                If etype > 0 Then
+                    kh = -1
+                End If
 
-        ' kind selects the wording: 0 names the base data file, and any other value the additional
-        ' one.
-        If kh < 0 Then
-            If kind = 0 Then
-                hstr = "ベース"
-            Else
-                hstr = "追加"
             End If
-            msg = hstr + "データファイルが違います！"
-            MsgBox(msg, , "データエラー")
-        End If
-        ' Every path that reaches here closes the reader, including rejected files.
-        fs.Close()
+
+            ' kind selects the wording: 0 names the base data file, and any other value the additional
+            ' one.
+            If kh < 0 Then
+                If kind = 0 Then
+                    hstr = "ベース"
+                Else
+                    hstr = "追加"
+                End If
+                msg = hstr + "データファイルが違います！"
+                MsgBox(msg, , "データエラー")
+            End If
+            ' Every path that reaches here closes the reader, including rejected files.
+        End Using
     End Sub
 #End Region
 

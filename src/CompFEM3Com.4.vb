@@ -10,209 +10,209 @@ Partial Module CompFEM3Com
     '---------------------------------------------------------------
     Public Sub DfileInpCU(ByVal fxx As String)
         Dim i, j, n As Integer
-        Dim objReader = New System.IO.StreamReader(fxx)
-        Dim stArray() As String = objReader.ReadLine.Split(CChar(","))
+        Using objReader As New System.IO.StreamReader(fxx)
+            Dim stArray() As String = objReader.ReadLine.Split(CChar(","))
 
-        ' Both header checks run before any ReDim, so a rejected file leaves the previously loaded
-        ' model untouched.
-        If stArray(0) <> "プログラム名" Then
-            MsgBox("本ソフトのUTF-8データファイルとは違います！", MsgBoxStyle.OkOnly, "データエラー")
-            objReader.Close()
-            Exit Sub
-        End If
-        If stArray(1) <> "CompFEM3D" Then
-            MsgBox("データファイルが違います！", MsgBoxStyle.OkOnly, "データエラー")
-            objReader.Close()
-            Exit Sub
-        End If
-        Title = CStr(objReader.ReadLine)
-        ' Each count is read from field 1 of its line and the label in field 0 is ignored. Only
-        ' the line order has to match DfileOutCU.
-        stArray = objReader.ReadLine.Split(CChar(","))
-        NpointC = CInt(stArray(1))
-        stArray = objReader.ReadLine.Split(CChar(","))
-        NelemC = CInt(stArray(1))
-        stArray = objReader.ReadLine.Split(CChar(","))
-        NmatC = CInt(stArray(1))
-        stArray = objReader.ReadLine.Split(CChar(","))
-        NboundPC = CInt(stArray(1))
-        stArray = objReader.ReadLine.Split(CChar(","))
-        NboundSC = CInt(stArray(1))
-        stArray = objReader.ReadLine.Split(CChar(","))
-        NforceC = CInt(stArray(1))
-        stArray = objReader.ReadLine.Split(CChar(","))
-        NforceAC = CInt(stArray(1))
-        stArray = objReader.ReadLine.Split(CChar(","))
-        NsurfC = CInt(stArray(1))
-        stArray = objReader.ReadLine.Split(CChar(","))
-        NspringC = CInt(stArray(1))
-        stArray = objReader.ReadLine.Split(CChar(","))
-        KindGravC = CInt(stArray(1))
-        stArray = objReader.ReadLine.Split(CChar(","))
-        Ngaus = CInt(stArray(1))
-        stArray = objReader.ReadLine.Split(CChar(","))
-        NdimC = CInt(stArray(1))
-        stArray = objReader.ReadLine.Split(CChar(","))
-        MpropC = CInt(stArray(1))
-
-        ' ReDim discards the previous model. Each upper bound equals its count, index 0 stays
-        ' unused, and every loop runs from 1 to the count.
-        ReDim KindEC(NelemC)
-        ReDim NNelemC(NelemC, 20)
-        ReDim NumMatC(NelemC)
-        ReDim AngleYBarC(NelemC)
-        ReDim CosYBar(NelemC, 3)
-        ReDim Xdata(NpointC), Ydata(NpointC), Zdata(NpointC)
-        ReDim DataMatC(NmatC, MpropC)
-        ReDim NrestPC(NboundPC)
-        ReDim JdirectPC(NboundPC, 6), VdirectPC(NboundPC, 6)
-        ReDim KBsurfC(NboundSC, 2), JdirectSC(NboundSC, 3), VdirectSC(NboundSC, 3)
-        ReDim KPforceC(NforceC)
-        ReDim ForceC(NforceC, 6)
-        ReDim ForceAC(NforceAC, 3)
-        ReDim XFA(NforceAC)
-        ReDim YFA(NforceAC)
-        ReDim ZFA(NforceAC)
-        ReDim KPsurfC(NsurfC, 2), PsurfC(NsurfC, 3)
-        ReDim KPspringC(NspringC, 2), CspringC(NspringC, 3), FspringC(NspringC, 3)
-
-        ' These reads skip the separator line and heading line that DfileOutCU writes before the
-        ' section. The number of skipped lines must match what the writer emits.
-        objReader.ReadLine()
-        objReader.ReadLine()
-        For i = 1 To NelemC
+            ' Both header checks run before any ReDim, so a rejected file leaves the previously loaded
+            ' model untouched.
+            If stArray(0) <> "プログラム名" Then
+                MsgBox("本ソフトのUTF-8データファイルとは違います！", MsgBoxStyle.OkOnly, "データエラー")
+                objReader.Close()
+                Exit Sub
+            End If
+            If stArray(1) <> "CompFEM3D" Then
+                MsgBox("データファイルが違います！", MsgBoxStyle.OkOnly, "データエラー")
+                objReader.Close()
+                Exit Sub
+            End If
+            Title = CStr(objReader.ReadLine)
+            ' Each count is read from field 1 of its line and the label in field 0 is ignored. Only
+            ' the line order has to match DfileOutCU.
             stArray = objReader.ReadLine.Split(CChar(","))
-            KindEC(i) = CInt(stArray(1))
-            NumMatC(i) = CInt(stArray(2))
-            For j = 1 To 20
-                ' Row layout is: field 0 the element number (ignored, rows are taken in file
-                ' order), 1 the kind, 2 the material, 3 to 22 the 20 node numbers, and 23 the
-                ' section Y-axis angle. A row with fewer than 24 fields throws.
-                NNelemC(i, j) = CInt(stArray(j + 2))
-            Next
-            AngleYBarC(i) = CSng(stArray(23))
-        Next
-        objReader.ReadLine()
-        objReader.ReadLine()
-        For i = 1 To NpointC
+            NpointC = CInt(stArray(1))
             stArray = objReader.ReadLine.Split(CChar(","))
-            ' Field 0 is ignored, so the i-th data row becomes node i.
-            Xdata(i) = CSng(stArray(1))
-            Ydata(i) = CSng(stArray(2))
-            Zdata(i) = CSng(stArray(3))
-        Next
-        objReader.ReadLine()
-        objReader.ReadLine()
-        For i = 1 To NmatC
+            NelemC = CInt(stArray(1))
             stArray = objReader.ReadLine.Split(CChar(","))
-            For j = 1 To MpropC
-                DataMatC(i, j) = CSng(stArray(j))
-            Next
-        Next
-        ' Restraint sections skip three lines because the writer emits a separator, a title and a
-        ' column line. Each optional section is read only when its count is positive, the same
-        ' condition the writer tests.
-        If NboundPC > 0 Then
-            objReader.ReadLine()
-            objReader.ReadLine()
-            objReader.ReadLine()
-            For i = 1 To NboundPC
-                stArray = objReader.ReadLine.Split(CChar(","))
-                NrestPC(i) = CInt(stArray(1))
-                For j = 1 To 6
-                    ' Field 1 is the node. Direction j takes a flag and value pair at fields 2j
-                    ' and 2j+1, e.g. j = 6 reads fields 12 and 13.
-                    n = 2 * j
-                    JdirectPC(i, j) = CInt(stArray(n))
-                    VdirectPC(i, j) = CSng(stArray(n + 1))
-                Next
-            Next
-        End If
+            NmatC = CInt(stArray(1))
+            stArray = objReader.ReadLine.Split(CChar(","))
+            NboundPC = CInt(stArray(1))
+            stArray = objReader.ReadLine.Split(CChar(","))
+            NboundSC = CInt(stArray(1))
+            stArray = objReader.ReadLine.Split(CChar(","))
+            NforceC = CInt(stArray(1))
+            stArray = objReader.ReadLine.Split(CChar(","))
+            NforceAC = CInt(stArray(1))
+            stArray = objReader.ReadLine.Split(CChar(","))
+            NsurfC = CInt(stArray(1))
+            stArray = objReader.ReadLine.Split(CChar(","))
+            NspringC = CInt(stArray(1))
+            stArray = objReader.ReadLine.Split(CChar(","))
+            KindGravC = CInt(stArray(1))
+            stArray = objReader.ReadLine.Split(CChar(","))
+            Ngaus = CInt(stArray(1))
+            stArray = objReader.ReadLine.Split(CChar(","))
+            NdimC = CInt(stArray(1))
+            stArray = objReader.ReadLine.Split(CChar(","))
+            MpropC = CInt(stArray(1))
 
-        If NboundSC > 0 Then
-            objReader.ReadLine()
-            objReader.ReadLine()
-            objReader.ReadLine()
-            For i = 1 To NboundSC
-                stArray = objReader.ReadLine.Split(CChar(","))
-                KBsurfC(i, 1) = CInt(stArray(1))
-                KBsurfC(i, 2) = CInt(stArray(2))
-                For j = 1 To 3
-                    ' Fields 1 and 2 are the element and face. Pair j sits at fields 2j+1 and
-                    ' 2j+2, e.g. j = 3 reads fields 7 and 8.
-                    n = 2 * j
-                    JdirectSC(i, j) = CInt(stArray(n + 1))
-                    VdirectSC(i, j) = CSng(stArray(n + 2))
-                Next
-            Next
-        End If
-        If NforceC > 0 Then
-            objReader.ReadLine()
-            objReader.ReadLine()
-            For i = 1 To NforceC
-                stArray = objReader.ReadLine.Split(CChar(","))
-                KPforceC(i) = CInt(stArray(1))
-                For j = 1 To 6
-                    ForceC(i, j) = CSng(stArray(j + 1))
-                Next
-            Next
-        End If
-        If NforceAC > 0 Then
-            objReader.ReadLine()
-            objReader.ReadLine()
-            For i = 1 To NforceAC
-                stArray = objReader.ReadLine.Split(CChar(","))
-                XFA(i) = CSng(stArray(1))
-                YFA(i) = CSng(stArray(2))
-                ZFA(i) = CSng(stArray(3))
-                For j = 1 To 3
-                    ' Fields 1 to 3 are the coordinates and fields 4 to 6 are the forces.
-                    ForceAC(i, j) = CSng(stArray(j + 3))
-                Next
-            Next
-        End If
+            ' ReDim discards the previous model. Each upper bound equals its count, index 0 stays
+            ' unused, and every loop runs from 1 to the count.
+            ReDim KindEC(NelemC)
+            ReDim NNelemC(NelemC, 20)
+            ReDim NumMatC(NelemC)
+            ReDim AngleYBarC(NelemC)
+            ReDim CosYBar(NelemC, 3)
+            ReDim Xdata(NpointC), Ydata(NpointC), Zdata(NpointC)
+            ReDim DataMatC(NmatC, MpropC)
+            ReDim NrestPC(NboundPC)
+            ReDim JdirectPC(NboundPC, 6), VdirectPC(NboundPC, 6)
+            ReDim KBsurfC(NboundSC, 2), JdirectSC(NboundSC, 3), VdirectSC(NboundSC, 3)
+            ReDim KPforceC(NforceC)
+            ReDim ForceC(NforceC, 6)
+            ReDim ForceAC(NforceAC, 3)
+            ReDim XFA(NforceAC)
+            ReDim YFA(NforceAC)
+            ReDim ZFA(NforceAC)
+            ReDim KPsurfC(NsurfC, 2), PsurfC(NsurfC, 3)
+            ReDim KPspringC(NspringC, 2), CspringC(NspringC, 3), FspringC(NspringC, 3)
 
-        If NsurfC > 0 Then
+            ' These reads skip the separator line and heading line that DfileOutCU writes before the
+            ' section. The number of skipped lines must match what the writer emits.
             objReader.ReadLine()
             objReader.ReadLine()
-            For i = 1 To NsurfC
+            For i = 1 To NelemC
                 stArray = objReader.ReadLine.Split(CChar(","))
-                For j = 1 To 2
-                    KPsurfC(i, j) = CInt(stArray(j))
+                KindEC(i) = CInt(stArray(1))
+                NumMatC(i) = CInt(stArray(2))
+                For j = 1 To 20
+                    ' Row layout is: field 0 the element number (ignored, rows are taken in file
+                    ' order), 1 the kind, 2 the material, 3 to 22 the 20 node numbers, and 23 the
+                    ' section Y-axis angle. A row with fewer than 24 fields throws.
+                    NNelemC(i, j) = CInt(stArray(j + 2))
                 Next
-                For j = 1 To 3
-                    PsurfC(i, j) = CSng(stArray(j + 2))
-                Next
+                AngleYBarC(i) = CSng(stArray(23))
             Next
-        End If
-        If NspringC > 0 Then
             objReader.ReadLine()
             objReader.ReadLine()
-            For i = 1 To NspringC
+            For i = 1 To NpointC
                 stArray = objReader.ReadLine.Split(CChar(","))
-                For j = 1 To 2
-                    KPspringC(i, j) = CInt(stArray(j))
+                ' Field 0 is ignored, so the i-th data row becomes node i.
+                Xdata(i) = CSng(stArray(1))
+                Ydata(i) = CSng(stArray(2))
+                Zdata(i) = CSng(stArray(3))
+            Next
+            objReader.ReadLine()
+            objReader.ReadLine()
+            For i = 1 To NmatC
+                stArray = objReader.ReadLine.Split(CChar(","))
+                For j = 1 To MpropC
+                    DataMatC(i, j) = CSng(stArray(j))
                 Next
+            Next
+            ' Restraint sections skip three lines because the writer emits a separator, a title and a
+            ' column line. Each optional section is read only when its count is positive, the same
+            ' condition the writer tests.
+            If NboundPC > 0 Then
+                objReader.ReadLine()
+                objReader.ReadLine()
+                objReader.ReadLine()
+                For i = 1 To NboundPC
+                    stArray = objReader.ReadLine.Split(CChar(","))
+                    NrestPC(i) = CInt(stArray(1))
+                    For j = 1 To 6
+                        ' Field 1 is the node. Direction j takes a flag and value pair at fields 2j
+                        ' and 2j+1, e.g. j = 6 reads fields 12 and 13.
+                        n = 2 * j
+                        JdirectPC(i, j) = CInt(stArray(n))
+                        VdirectPC(i, j) = CSng(stArray(n + 1))
+                    Next
+                Next
+            End If
+
+            If NboundSC > 0 Then
+                objReader.ReadLine()
+                objReader.ReadLine()
+                objReader.ReadLine()
+                For i = 1 To NboundSC
+                    stArray = objReader.ReadLine.Split(CChar(","))
+                    KBsurfC(i, 1) = CInt(stArray(1))
+                    KBsurfC(i, 2) = CInt(stArray(2))
+                    For j = 1 To 3
+                        ' Fields 1 and 2 are the element and face. Pair j sits at fields 2j+1 and
+                        ' 2j+2, e.g. j = 3 reads fields 7 and 8.
+                        n = 2 * j
+                        JdirectSC(i, j) = CInt(stArray(n + 1))
+                        VdirectSC(i, j) = CSng(stArray(n + 2))
+                    Next
+                Next
+            End If
+            If NforceC > 0 Then
+                objReader.ReadLine()
+                objReader.ReadLine()
+                For i = 1 To NforceC
+                    stArray = objReader.ReadLine.Split(CChar(","))
+                    KPforceC(i) = CInt(stArray(1))
+                    For j = 1 To 6
+                        ForceC(i, j) = CSng(stArray(j + 1))
+                    Next
+                Next
+            End If
+            If NforceAC > 0 Then
+                objReader.ReadLine()
+                objReader.ReadLine()
+                For i = 1 To NforceAC
+                    stArray = objReader.ReadLine.Split(CChar(","))
+                    XFA(i) = CSng(stArray(1))
+                    YFA(i) = CSng(stArray(2))
+                    ZFA(i) = CSng(stArray(3))
+                    For j = 1 To 3
+                        ' Fields 1 to 3 are the coordinates and fields 4 to 6 are the forces.
+                        ForceAC(i, j) = CSng(stArray(j + 3))
+                    Next
+                Next
+            End If
+
+            If NsurfC > 0 Then
+                objReader.ReadLine()
+                objReader.ReadLine()
+                For i = 1 To NsurfC
+                    stArray = objReader.ReadLine.Split(CChar(","))
+                    For j = 1 To 2
+                        KPsurfC(i, j) = CInt(stArray(j))
+                    Next
+                    For j = 1 To 3
+                        PsurfC(i, j) = CSng(stArray(j + 2))
+                    Next
+                Next
+            End If
+            If NspringC > 0 Then
+                objReader.ReadLine()
+                objReader.ReadLine()
+                For i = 1 To NspringC
+                    stArray = objReader.ReadLine.Split(CChar(","))
+                    For j = 1 To 2
+                        KPspringC(i, j) = CInt(stArray(j))
+                    Next
+                    For j = 1 To 3
+                        ' Fields 1 and 2 are the two nodes. Stiffness and force for direction j sit at
+                        ' fields 2j+1 and 2j+2, covering fields 3 to 8.
+                        n = 2 * j
+                        CspringC(i, j) = CSng(stArray(n + 1))
+                        FspringC(i, j) = CSng(stArray(n + 2))
+                    Next
+                Next
+            End If
+            If KindGravC > 0 Then
+                objReader.ReadLine()
+                objReader.ReadLine()
+                stArray = objReader.ReadLine.Split(CChar(","))
+                ' The gravity line has no leading index column, so the three factors sit in fields 0
+                ' to 2. GravMultiC is not resized here and must already reach index 3.
                 For j = 1 To 3
-                    ' Fields 1 and 2 are the two nodes. Stiffness and force for direction j sit at
-                    ' fields 2j+1 and 2j+2, covering fields 3 to 8.
-                    n = 2 * j
-                    CspringC(i, j) = CSng(stArray(n + 1))
-                    FspringC(i, j) = CSng(stArray(n + 2))
+                    GravMultiC(j) = CSng(stArray(j - 1))
                 Next
-            Next
-        End If
-        If KindGravC > 0 Then
-            objReader.ReadLine()
-            objReader.ReadLine()
-            stArray = objReader.ReadLine.Split(CChar(","))
-            ' The gravity line has no leading index column, so the three factors sit in fields 0
-            ' to 2. GravMultiC is not resized here and must already reach index 3.
-            For j = 1 To 3
-                GravMultiC(j) = CSng(stArray(j - 1))
-            Next
-        End If
-        objReader.Close()
+            End If
+        End Using
 
     End Sub
     ''------------------------------------------------------------------------
