@@ -68,6 +68,7 @@ Partial Module CompFEM3Com
             yc = yb + 1.0!
             gr.DrawString(aa, fonta, Drawing.Brushes.White, xc, yc)
             gr.DrawString(aa, fonta, Drawing.Brushes.Purple, xb, yb)
+            fonta.Dispose()
         End If
     End Sub
     ''' <summary>
@@ -570,6 +571,7 @@ thisline:
         FreeMemoryGet = PerCnt.NextValue
         ' Where the counter is missing (Mono) it gives 0: the free memory then comes from the VB runtime.
         If FreeMemoryGet <= 0 Then FreeMemoryGet = New Devices.ComputerInfo().AvailablePhysicalMemory / 1024
+        PerCnt.Dispose()
         PerCnt = Nothing
     End Function
     ''' <summary>

@@ -697,6 +697,7 @@ nextns:
         Next i
 
         gr.FillPolygon(brush1, a)
+        brush1.Dispose()
         If kind <= 0 Then Exit Sub
         gr.DrawPolygon(Pens.Black, a)
 
