@@ -697,6 +697,7 @@ nextns:
         Next i
 
         gr.FillPolygon(brush1, a)
+        brush1.Dispose()
         If kind <= 0 Then Exit Sub
         gr.DrawPolygon(Pens.Black, a)
 
@@ -969,7 +970,7 @@ nextns:
             GoTo nextes
 
 LineCheck:
-            For k = 1 To 20
+            For k = 1 To 2
                 kp = NNelemC(ke, k)
                 If KAppPoint(kp) <> 0 Then GoTo 20
                 ch = Xscreen(kp) - Xmouse(1)
