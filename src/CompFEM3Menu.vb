@@ -6,10 +6,14 @@ Imports System.Runtime.InteropServices
 Public Class CompFEM3Menu
 
     ''' <summary>
-    ''' Opens recent-file slot i through the same AnalDat6 window as the file-read menu. Fm must be
-    ''' set before the form is created, and InOut 0 selects reading, as in MenuFile0_Click.
+    ''' Opens recent-file slot i through the same AnalDat6 window as the file-read menu, after the
+    ''' same unsaved-data check. Fm must be set before the form is created, and InOut 0 selects
+    ''' reading, as in MenuFile0_Click.
     ''' </summary>
     Private Sub UFileAOpen(ByVal i As Integer)
+        Dim iconf As Integer
+        DataStoreCheck(iconf)
+        If iconf = 7 Then Exit Sub
         Fm = UFileA(i)
         InOut = 0
         Dim AnalDat6 As New AnalDat6
