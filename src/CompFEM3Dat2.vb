@@ -875,6 +875,7 @@ Public Class CompFEM3Dat2
         Dim Jdata As Integer               'データ列の上限
         Dim IendD As Integer               '貼り付け行の上限
         Dim JendD As Integer               '貼り付け列の上限
+        Dim Xkey As Single                 '行削除の印
 
         ' Non-text content is refused before any store or snapshot, so the previous undo data
         ' stays usable.
@@ -898,6 +899,15 @@ Public Class CompFEM3Dat2
         If line_datas(Ylast - 1) = "" Then Ylast = Ylast - 1  '戻り値は要素数
         Ipos = DataGrid1.CurrentCell.ColumnIndex
         Jpos = DataGrid1.CurrentCell.RowIndex
+        ' Rows marked for removal above the paste row go in the store below, so the row that was
+        ' picked moves up by their number. Stage 6 marks with -999 in X, the others with a negative
+        ' key.
+        If KStage >= 3 And KStage <= 8 Then
+            For I = 0 To DataGrid1.CurrentCell.RowIndex - 1
+                Xkey = Val(Dtx.Rows(I).Item(1))
+                If (KStage = 6 And Xkey = -999.0) Or (KStage <> 6 And CInt(Xkey) < 0) Then Jpos = Jpos - 1
+            Next I
+        End If
 
         ' Ipos is the column and Jpos the row, so Inum keeps the row and Jnum the column. This
         ' matches their use in the Disp methods and in DataGrid1(Jnum, Inum).
@@ -910,7 +920,8 @@ Public Class CompFEM3Dat2
         KStageP = KStage + 1
         ' The grid is stored into the arrays first, so pasted cells overwrite current values and
         ' the later Disp call rebuilds the grid from the arrays. For stages that remove rows with
-        ' a negative key, that removal happens in this store.
+        ' a negative key, that removal happens in this store, so they show the grid again before
+        ' its size and snapshot are taken.
         Select Case KStage
             Case 0
                 EDatStore()
@@ -925,29 +936,35 @@ Public Class CompFEM3Dat2
                 JendD = 14
                 MDatStore()
             Case 3
-                Jdata = NboundPC - 1
                 JendD = 13
                 BDatStore()
+                BDatDisp()
+                Jdata = NboundPC - 1
             Case 4
-                Jdata = NboundSC - 1
                 JendD = 8
                 BSDatStore()
+                BSDatDisp()
+                Jdata = NboundSC - 1
             Case 5
-                Jdata = NforceC - 1
                 JendD = 7
                 FDatStore()
+                FDatDisp()
+                Jdata = NforceC - 1
             Case 6
-                Jdata = NforceAC - 1
                 JendD = 6
                 FADatStore()
+                FADatDisp()
+                Jdata = NforceAC - 1
             Case 7
-                Jdata = NsurfC - 1
                 JendD = 5
                 HDatStore()
+                HDatDisp()
+                Jdata = NsurfC - 1
             Case 8
-                Jdata = NspringC - 1
                 JendD = 8
                 SDatStore()
+                SDatDisp()
+                Jdata = NspringC - 1
         End Select
 
         ' Snapshot of the grid before the paste, indexed (column, row): columns 0..JendD, rows
@@ -1544,7 +1561,8 @@ Public Class CompFEM3Dat2
             Try
                 StrX = InputBox(Msg, "一括コピー")
 
-                If StrX = "" Then Exit Sub
+                ' Cancel ends the loop like -1, so copies made in earlier rounds are shown at endX.
+                If StrX = "" Then Exit Do
                 ' A number too large for Integer makes CInt throw, which ends the loop the same
                 ' way as -1.
                 Icopy = CInt(Val(StrX))
@@ -1552,12 +1570,12 @@ Public Class CompFEM3Dat2
 
                 Msg = "次に、コピー先の開始" + LabelX + "を入力してください。"
                 StrX = InputBox(Msg, "一括コピー")
-                If StrX = "" Then Exit Sub
+                If StrX = "" Then Exit Do
                 NbeginC = CInt(Val(StrX))
 
                 Msg = "最後に、コピー先の終了" + LabelX + "を入力してください。"
                 StrX = InputBox(Msg, "一括コピー")
-                If StrX = "" Then Exit Sub
+                If StrX = "" Then Exit Do
                 NendC = CInt(Val(StrX))
             Catch
                 Exit Do
@@ -1708,6 +1726,9 @@ endX:
 
     Private Sub Button5_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button5.Click
         PasteTreat()
+        ' As for Ctrl+V in DataGrid1_KeyDown, so 次へ stores the pasted grid.
+        KdataChange = 1
+        Kchange = 1
     End Sub
 
     Private Sub Button6_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button6.Click
