@@ -55,6 +55,9 @@ Public Class CompFEM3Dat9
         '立体データ傾向編集
         Kview1 = 1
         Call CompFEM3Com.Elem3DPrep()
+        ' The model's own center, which CenterPos is measured from (see Button5_Click).
+        Call CompFEM3Com.AxisCheck(CompFEM3Com.KE1, CompFEM3Com.KE2, CompFEM3Com.Rlenmax, _
+             CompFEM3Com.AxisMax, CompFEM3Com.AxisMin, CompFEM3Com.Xdata, CompFEM3Com.Ydata, CompFEM3Com.Zdata)
 
         ' －立体図作成のための全体座標系の設定－
         '      投影距離　＝　全体座標系での最大長さの　DistFactor倍 
@@ -68,11 +71,11 @@ Public Class CompFEM3Dat9
         Dim H1 As Integer
         For H1 = 1 To CompFEM3Com.NpointC
             CompFEM3Com.Xmodel(H1) = _
-            CompFEM3Com.Xdata(H1) - CompFEM3Com.CenterPos(1)
+            CompFEM3Com.Xdata(H1) - 0.5 * (CompFEM3Com.AxisMin(1) + CompFEM3Com.AxisMax(1)) - CompFEM3Com.CenterPos(1)
             CompFEM3Com.Ymodel(H1) = _
-            CompFEM3Com.Ydata(H1) - CompFEM3Com.CenterPos(2)
+            CompFEM3Com.Ydata(H1) - 0.5 * (CompFEM3Com.AxisMin(2) + CompFEM3Com.AxisMax(2)) - CompFEM3Com.CenterPos(2)
             CompFEM3Com.Zmodel(H1) = _
-            CompFEM3Com.Zdata(H1) - CompFEM3Com.CenterPos(3)
+            CompFEM3Com.Zdata(H1) - 0.5 * (CompFEM3Com.AxisMin(3) + CompFEM3Com.AxisMax(3)) - CompFEM3Com.CenterPos(3)
         Next H1
 
         ' 視点の Ｚ座標を変える
@@ -115,6 +118,8 @@ Public Class CompFEM3Dat9
         Application.DoEvents()
 
         gr.DrawString(CompFEM3Com.Title, SfontC, SbrushC, 4, 4) '文字列の表示
+        SfontC.Dispose()
+        SbrushC.Dispose()
 
 
         '面の作画
@@ -797,7 +802,8 @@ Public Class CompFEM3Dat9
         ' －立体図作成のための全体座標系の設定－
         '      モデルの４隅と中心点を求める
         For H1 = 1 To 3
-            ' This single center is used for both models in pass 2 and later in DrawExecute.
+            ' The extents were measured about each model's own center, so pass 2 and DrawExecute
+            ' subtract this center after that one.
             CompFEM3Com.CenterPos(H1) = 0.5 * (AxisMin1(H1) + AxisMax1(H1))
         Next H1
 
@@ -827,11 +833,13 @@ Public Class CompFEM3Dat9
            CompFEM3Com.Zmodel(CompFEM3Com.NpointC), CompFEM3Com.Xview(CompFEM3Com.NpointC), _
            CompFEM3Com.Yview(CompFEM3Com.NpointC), CompFEM3Com.Zview(CompFEM3Com.NpointC), _
            CompFEM3Com.Xscreen(CompFEM3Com.NpointC), CompFEM3Com.Yscreen(CompFEM3Com.NpointC)
+            Call CompFEM3Com.AxisCheck(CompFEM3Com.KE1, CompFEM3Com.KE2, CompFEM3Com.Rlenmax, _
+                 CompFEM3Com.AxisMax, CompFEM3Com.AxisMin, CompFEM3Com.Xdata, CompFEM3Com.Ydata, CompFEM3Com.Zdata)
             '      まず中心点を全体座標系の原点としてからZ軸回りにANGLEだけ回転
             For H2 = 1 To CompFEM3Com.NpointC
-                CompFEM3Com.Xmodel(H2) = CompFEM3Com.Xdata(H2) - CompFEM3Com.CenterPos(1)
-                CompFEM3Com.Ymodel(H2) = CompFEM3Com.Ydata(H2) - CompFEM3Com.CenterPos(2)
-                CompFEM3Com.Zmodel(H2) = CompFEM3Com.Zdata(H2) - CompFEM3Com.CenterPos(3)
+                CompFEM3Com.Xmodel(H2) = CompFEM3Com.Xdata(H2) - 0.5 * (CompFEM3Com.AxisMin(1) + CompFEM3Com.AxisMax(1)) - CompFEM3Com.CenterPos(1)
+                CompFEM3Com.Ymodel(H2) = CompFEM3Com.Ydata(H2) - 0.5 * (CompFEM3Com.AxisMin(2) + CompFEM3Com.AxisMax(2)) - CompFEM3Com.CenterPos(2)
+                CompFEM3Com.Zmodel(H2) = CompFEM3Com.Zdata(H2) - 0.5 * (CompFEM3Com.AxisMin(3) + CompFEM3Com.AxisMax(3)) - CompFEM3Com.CenterPos(3)
             Next H2
             ' These view settings must match DrawExecute exactly. If they differ, the screen
             ' bounds gathered here will not fit the drawn pictures.
@@ -1100,7 +1108,6 @@ Public Class CompFEM3Dat9
         '**********************************
         '***   ベース構造の作画
         '**********************************
-        Dim gr As Graphics = PictureBox1.CreateGraphics()
         Dim S1 As String
         Dim fs1, i, n1, Kinput1 As Integer
         '
@@ -1142,9 +1149,11 @@ Public Class CompFEM3Dat9
             n1 = i
         End If
         Application.DoEvents()
-        gr.Clear(Color.White)
-        Call DrawExecute(n1, gr)
-        gr.Dispose()
+        ' Created only here, so the exits above leave no Graphics behind.
+        Using gr As Graphics = PictureBox1.CreateGraphics()
+            gr.Clear(Color.White)
+            Call DrawExecute(n1, gr)
+        End Using
     End Sub
     ''' <summary>
     ''' Same as Picture1Draw, but for the added file and join node KP3add.
@@ -1153,7 +1162,6 @@ Public Class CompFEM3Dat9
         '**********************************
         '***   追加構造の作画
         '**********************************
-        Dim gr As Graphics = PictureBox2.CreateGraphics()
         Dim S1 As String
         Dim fs1, i, n1, Kinput1 As Integer
         '
@@ -1193,9 +1201,10 @@ Public Class CompFEM3Dat9
             n1 = i
         End If
         Application.DoEvents()
-        gr.Clear(Color.White)
-        Call DrawExecute(n1, gr)
-        gr.Dispose()
+        Using gr As Graphics = PictureBox2.CreateGraphics()
+            gr.Clear(Color.White)
+            Call DrawExecute(n1, gr)
+        End Using
     End Sub
     Private Sub OpenFileDialog1_FileOk(ByVal sender As System.Object, ByVal e As System.ComponentModel.CancelEventArgs) Handles OpenFileDialog1.FileOk
         CompFEM3Com.KfileOK = 1

@@ -151,4 +151,34 @@ Public Class DataEntryTests
             f2.Close()
         End Try
     End Sub
+
+    <Fact>
+    Public Sub PreviewOfModelFarFromOriginIsUnchanged()
+        Dim shots As New List(Of Single())
+        For Each d In {0, 1000}
+            Using f As New CompFEM3Dat9
+                f.Show()
+                f.TextBox1.Text = Shifted("base_fem3d.dat", d)
+                f.TextBox2.Text = Shifted("add_bars3d.dat", d)
+                Boxes.Clear()
+                AnswerBoxes(Sub() f.Button5.PerformClick())
+            End Using
+            Assert.Empty(Boxes)
+            shots.Add(Xscreen.Concat(Yscreen).ToArray())
+        Next
+        Assert.Equal(shots(0), shots(1))
+    End Sub
+
+    ''' <summary>A copy of a tests/data file with every node moved by d in X and Y.</summary>
+    Private Shared Function Shifted(name As String, d As Integer) As String
+        Dim nodes = False
+        Dim p = Path.Combine(Path.GetTempPath(), name)
+        File.WriteAllLines(p, File.ReadAllLines(DataFile(name)).Select(Function(l)
+                                                                          Dim s = l.Split(","c)
+                                                                          If nodes And s.Length = 4 Then Return s(0) & "," & Str(Val(s(1)) + d) & "," & Str(Val(s(2)) + d) & "," & s(3)
+                                                                          nodes = l.StartsWith("節点データ")
+                                                                          Return l
+                                                                      End Function))
+        Return p
+    End Function
 End Class
