@@ -728,6 +728,7 @@ Partial Module CompFEM3Com
             Rnx = 2 * Rny
             gr.DrawEllipse(Pens.Red, X1 - Rny, Y1 - Rny, Rnx, Rnx)
         End If
+        SolidPen.Dispose()
         '
     End Sub
 

@@ -17,6 +17,8 @@ Public Class CompFEM3Post
 
         Do
             aa = f0.ReadLine()
+            ' A file without this section ends here, and the caller reports it.
+            If aa Is Nothing Then Throw New IO.EndOfStreamException()
         Loop Until aa = "＜最大値データ（変位）＞"
         CalcRes = CalcRes & Cr & aa
 
@@ -93,9 +95,11 @@ Public Class CompFEM3Post
         '------------------------------------------------
         Dim f0 As New System.IO.StreamReader(Fy)
 
+        ' At the end of a file without a section ss is Nothing, and the Split after the loop throws
+        ' to the caller, which reports it.
         Do
             ss = f0.ReadLine()
-        Loop Until ss = "＊＊ 拘束境界の節点反力 ＊＊"
+        Loop Until ss Is Nothing OrElse ss = "＊＊ 拘束境界の節点反力 ＊＊"
 
         ss = f0.ReadLine()
 
@@ -124,7 +128,7 @@ Public Class CompFEM3Post
 
         Do
             ss = f0.ReadLine()
-        Loop Until ss = "＜最大値データ（変位）＞"
+        Loop Until ss Is Nothing OrElse ss = "＜最大値データ（変位）＞"
 
         ss = f0.ReadLine()
         ss = f0.ReadLine()
@@ -156,7 +160,7 @@ Public Class CompFEM3Post
 
         Do
             ss = f0.ReadLine()
-        Loop Until ss = "＜最大値データ（立体要素の応力）＞"
+        Loop Until ss Is Nothing OrElse ss = "＜最大値データ（立体要素の応力）＞"
         ss = f0.ReadLine()
         ss = f0.ReadLine()
 
@@ -172,7 +176,7 @@ Public Class CompFEM3Post
 
         Do
             ss = f0.ReadLine()
-        Loop Until ss = "＜最大値データ（部材要素の応力・軸力等）＞"
+        Loop Until ss Is Nothing OrElse ss = "＜最大値データ（部材要素の応力・軸力等）＞"
 
         ss = f0.ReadLine()
         ss = f0.ReadLine()
@@ -584,33 +588,39 @@ Public Class CompFEM3Post
         Call TmpFileOut()
 
         ' Kinds 1-3 need per-node arrays sized from NpointC before Elem3DPrep and CfileDispU fill
-        ' them. Kinds 4 and 5 read only the result file.
-        If KindPost < 4 Then
-            ReDim Tdisp(NpointC, 3)
-            ReDim Tu(NpointC)
-            ReDim Xnew(NpointC)
-            ReDim Ynew(NpointC)
-            ReDim Znew(NpointC)
+        ' them. Kinds 4 and 5 read only the result file. A result file without the sections read
+        ' (such as that of a run stopped by a data error) is reported, and this dialog stays open.
+        Try
+            If KindPost < 4 Then
+                ReDim Tdisp(NpointC, 3)
+                ReDim Tu(NpointC)
+                ReDim Xnew(NpointC)
+                ReDim Ynew(NpointC)
+                ReDim Znew(NpointC)
 
-            Call Elem3DPrep()
-            Call CfileDispU(Fy, Tdisp)
-        End If
+                Call Elem3DPrep()
+                Call CfileDispU(Fy, Tdisp)
+            End If
 
-        Select Case KindPost
-            Case 1
-                Dim fp As New CompFEM3Pos1
-                fp.Show()
-            Case 2
-                Dim fa As New CompFEM3Pos6
-                fa.Show()
-            Case 3
-                Dim fd As New CompFEM3Pos1
-                fd.Show()
-            Case 4
-                Call ResDataTreat()
-            Case 5
-                Call ResDataKeyDisp()
-        End Select
+            Select Case KindPost
+                Case 1
+                    Dim fp As New CompFEM3Pos1
+                    fp.Show()
+                Case 2
+                    Dim fa As New CompFEM3Pos6
+                    fa.Show()
+                Case 3
+                    Dim fd As New CompFEM3Pos1
+                    fd.Show()
+                Case 4
+                    Call ResDataTreat()
+                Case 5
+                    Call ResDataKeyDisp()
+            End Select
+        Catch ex As Exception
+            MsgBox("結果データファイルを読み込めません！", MsgBoxStyle.OkOnly, "ファイルエラー")
+            Exit Sub
+        End Try
 
         ' The view forms are shown modelessly, so closing this dialog leaves them open.
         Me.Close()

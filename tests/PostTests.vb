@@ -46,11 +46,14 @@ Public Class PostTests
         Assert.Contains("δX,        2.502139E-05,       27", Boxes.Single())
     End Sub
 
-    <Fact>
-    Public Sub FileWithoutDisplacementsIsNotReadForever()
-        DfileInpCU(DataFile("model1.dat"))
-        Dim t(NpointC, 3) As Single
-        Dim read = Threading.Tasks.Task.Run(Sub() CfileDispU(DataFile("model1.dat"), t))
-        Assert.Throws(Of AggregateException)(Function() read.Wait(10000))
+    <Theory>
+    <InlineData(2)>
+    <InlineData(4)>
+    <InlineData(5)>
+    Public Sub ResultFileWithoutResultsIsReported(kind As Integer)
+        ' The data file itself stands in for a result file of a run that stopped: no section is there.
+        Dim read = Threading.Tasks.Task.Run(Sub() RunPost(kind, DataFile("model1.dat"), DialogResult.OK))
+        Assert.True(read.Wait(10000))
+        Assert.Equal("ファイルエラー", Boxes.Single().Split(":"c)(0))
     End Sub
 End Class
