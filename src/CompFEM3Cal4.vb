@@ -56,7 +56,7 @@ Public Class CompFEM3Cal4
         Dim EE, RNU As Double
         Dim Ebuf(6), BuK(60), Zbuf(60) As Single
 
-        SwK.WriteLine("-----------------------------------------------")
+        SwK.WriteLine(DotLine)
         SwK.WriteLine("＊＊ 拘束境界の節点反力 ＊＊")
         CbuK = "＜節点番号、Ｆx、Ｆy、Ｆz、Ｍx、Ｍy、Ｍz＞"
         SwK.WriteLine(CbuK)
@@ -2577,7 +2577,7 @@ Public Class CompFEM3Cal4
         Dim Cbuf As String = "［入力データファイル］," + Fm
         SwK.WriteLine(Cbuf)
         '
-        SwK.WriteLine("-----------------------------------------------")
+        SwK.WriteLine(DotLine)
         '
     End Sub
     Private Sub ResFile2(ByVal Mb As Integer)
@@ -2588,7 +2588,7 @@ Public Class CompFEM3Cal4
             Cbuf = "ＦＥＭ行列分割数," + Str(NDmatrix)
             SwK.WriteLine(Cbuf)
         End If
-        SwK.WriteLine("-----------------------------------------------")
+        SwK.WriteLine(DotLine)
         SwK.WriteLine("＊＊＊ 計算結果（バンドマトリックス法） ＊＊＊")
         Cbuf = "計算マトリックスの変数個数、ハーフバンド幅、保存インデックス数"
         SwK.WriteLine(Cbuf)
@@ -2601,7 +2601,7 @@ Public Class CompFEM3Cal4
         Ne = (Nw + 1) * (Mb + 1)
         Cbuf = "   " + Str(Neff) + ",   " + Str(Mb) + ",   " + Str(Ne)
         SwK.WriteLine(Cbuf)
-        SwK.WriteLine("-----------------------------------------------")
+        SwK.WriteLine(DotLine)
 
     End Sub
     Private Sub ResFile3(ByVal iconv As Integer, ByVal nk As Integer, ByVal eps As Single)
@@ -2619,7 +2619,7 @@ Public Class CompFEM3Cal4
             SwK.WriteLine(Cbuf)
             Cbuf = "誤差率," + Str(eps)
             SwK.WriteLine(Cbuf)
-            SwK.WriteLine("-----------------------------------------------")
+            SwK.WriteLine(DotLine)
         End If
         SwK.WriteLine("＊＊ 変位の出力１ ＊＊")
         SwK.WriteLine("＜節点番号、δX、δY、δZ＞")
@@ -2667,7 +2667,7 @@ Public Class CompFEM3Cal4
         Dim KS As String
         Dim J, K, N1 As Integer
         '
-        SwK.WriteLine("-----------------------------------------------")
+        SwK.WriteLine(DotLine)
         Cbuf = "＜最大値データ（変位）＞"
         SwK.WriteLine(Cbuf)
         CalcRes = Cbuf
@@ -3328,7 +3328,7 @@ Public Class CompFEM3Cal4
             End If
         Next
         '
-        SwK.WriteLine("-----------------------------------------------")
+        SwK.WriteLine(DotLine)
         SwK.WriteLine("＊＊ 立体要素の節点応力の出力 ＊＊")
         Cbuf = "＜節点番号、σx、σy、σz、τxy、τyz、τzx、"
         Cbuf = Cbuf + "σmax、σmin、τmax、σmises＞"

@@ -66,7 +66,7 @@ Public Class CompFEM3Cal5
         Dim Nbase As Integer, Nn As Integer, Nsize As Integer, RA As Single
         Dim Emod As Double, Rnu As Double, Kr As Integer
         '
-        SwK.WriteLine("-----------------------------------------------")
+        SwK.WriteLine(CompFEM3Com.DotLine)
         SwK.WriteLine("＊＊ 拘束境界の節点反力 ＊＊")
         [As] = "＜節点番号、Ｆx、Ｆy、Ｆz、Ｍx、Ｍy、Ｍz＞"
         SwK.WriteLine([As])
@@ -2679,7 +2679,7 @@ Public Class CompFEM3Cal5
         SwK.WriteLine(CompFEM3Com.Title)                            'タイトル
         [As] = "［入力データファイル］," & CompFEM3Com.Fm
         SwK.WriteLine([As])
-        SwK.WriteLine("-----------------------------------------------")
+        SwK.WriteLine(CompFEM3Com.DotLine)
         '
     End Sub
 
@@ -2693,7 +2693,7 @@ Public Class CompFEM3Cal5
         SwK.WriteLine([As])
         [As] = "   " & Str(Neff) & ",   " & Str(mb) & ",   " & Str(NumEff)
         SwK.WriteLine([As])
-        SwK.WriteLine("-----------------------------------------------")
+        SwK.WriteLine(CompFEM3Com.DotLine)
         '
     End Sub
 
@@ -2714,7 +2714,7 @@ Public Class CompFEM3Cal5
             SwK.WriteLine([As])
             [As] = "誤差率," & Str(eps)
             SwK.WriteLine([As])
-            SwK.WriteLine("-----------------------------------------------")
+            SwK.WriteLine(CompFEM3Com.DotLine)
         End If
         '
         SwK.WriteLine("＊＊ 変位の出力１ ＊＊")
@@ -2755,7 +2755,7 @@ Public Class CompFEM3Cal5
     Private Sub ResFile4()
         '       計算での最大値一覧作成
         Dim [As] As String = ""
-        SwK.WriteLine("-----------------------------------------------")
+        SwK.WriteLine(CompFEM3Com.DotLine)
 
         Dim ac As String
         Dim ds, s1 As String
@@ -3385,7 +3385,7 @@ Public Class CompFEM3Cal5
 
         '
         '   応力の平均化、出力
-        SwK.WriteLine("-----------------------------------------------")
+        SwK.WriteLine(CompFEM3Com.DotLine)
         SwK.WriteLine("＊＊ 立体要素の節点応力の出力 ＊＊")
         [As] = "＜節点番号、σx、σy、σz、τxy、τyz、τzx、"
         [As] &= "σmax、σmin、τmax、σmises＞"
