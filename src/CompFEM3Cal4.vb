@@ -1015,9 +1015,7 @@ Public Class CompFEM3Cal4
     ''' − 24 + 22 − 6 = 0.
     ''' </summary>
     Private Function EquaValue(ByVal cbuf() As Double, ByVal xb As Double) As Double
-        Dim cc As Double
-        cc = xb ^ 3 + cbuf(2) * xb * xb + cbuf(1) * xb + cbuf(0)
-        EquaValue = cc
+        EquaValue = xb ^ 3 + cbuf(2) * xb * xb + cbuf(1) * xb + cbuf(0)
     End Function
     ''' <summary>
     ''' Loads given by coordinates. ElemFA finds the solid element Ne holding the point, and the
@@ -3260,7 +3258,7 @@ Public Class CompFEM3Cal4
         Dim GG As Graphics = PictureBox2.CreateGraphics
         Dim Cbuf, crem As String
         Dim N, K, J, L, M, KD, KB, Ie, Ic, Im1 As Integer
-        Dim Ee, Rn, Nu, S1, S2, S3, S4, S5, S6 As Double
+        Dim Ee, Rn, S1, S2, S3, S4, S5, S6 As Double
         Dim Myfont As New Font("ＭＳ ゴシック", 9)
         Dim Newbrush As Brush = New SolidBrush(Color.Black)
         '
@@ -3304,8 +3302,7 @@ Public Class CompFEM3Cal4
                     For J = 1 To 6
                         Spoint(N, J) = 0
                         For Ic = 1 To 27
-                            Nu = Tr(N, Ic)
-                            Spoint(N, J) = Spoint(N, J) + Nu * Sgaus(Ic, J)
+                            Spoint(N, J) = Spoint(N, J) + Tr(N, Ic) * Sgaus(Ic, J)
                         Next
                     Next
                 Next
@@ -3490,7 +3487,7 @@ Public Class CompFEM3Cal4
     ''' spanning several days still adds only one day.
     ''' </summary>
     Private Function TimeLap(ByVal date1 As Date, ByVal date2 As Date) As Single
-        Dim Rm, R1, R2 As Single
+        Dim Rm, R1 As Single
         '
         R1 = 0
         If date1.Date <> date2.Date Then R1 = 3600 * 24
@@ -3500,8 +3497,7 @@ Public Class CompFEM3Cal4
         R1 = R1 + 3600 * date2.Hour + 60 * date2.Minute
         R1 = R1 + date2.Second + 0.001 * date2.Millisecond
         '
-        R2 = R1 - Rm
-        TimeLap = R2
+        TimeLap = R1 - Rm
         '
     End Function
     '

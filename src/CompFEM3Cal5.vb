@@ -1073,9 +1073,7 @@ Public Class CompFEM3Cal5
         '三次方程式の値を求める。
         '   引数；cbuf()=4次元の配列の内、0～2で定義
         '           (0)が０次(X^0)、(1)が1次(X^1)、.....
-        Dim índex As Double
-        índex = xb ^ 3 + cbuf(2) * xb * xb + cbuf(1) * xb + cbuf(0)
-        Return índex
+        Return xb ^ 3 + cbuf(2) * xb * xb + cbuf(1) * xb + cbuf(0)
     End Function
 
     Private Sub FALoadSet()
