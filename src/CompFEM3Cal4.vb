@@ -843,8 +843,8 @@ Public Class CompFEM3Cal4
                               ByVal nbase As Integer, ByVal i1 As Integer, _
                               ByVal i2 As Integer, ByRef kset As Integer)
         Dim N, M, L, K1, IC, N1, N2, N3 As Integer
-        Dim Kind, NvarB, KD As Integer
-        Kind = 0
+        Dim K, NvarB, KD As Integer
+        K = 0
         For M = 1 To 2
             L = NNelemC(ie, M)
             If KindEC(ie) < 3 Then
@@ -857,28 +857,28 @@ Public Class CompFEM3Cal4
                 End If
                 KD = NvarPSum(Kcomp(L) - 1)
                 For N = 1 To K1
-                    Kind = Kind + 1
+                    K = K + 1
                     KD = KD + 1
-                    NPrefer(Kind) = Lcomp(KD)
-                    If istage > 0 Then Efb(Kind) = Tf(Lcomp(KD))
+                    NPrefer(K) = Lcomp(KD)
+                    If istage > 0 Then Efb(K) = Tf(Lcomp(KD))
                 Next
             Else
                 NvarB = 12
                 KD = NvarPSum(Kcomp(L) - 1)
                 N1 = NvarP(Kcomp(L))
                 For N = 1 To 6
-                    Kind = Kind + 1
+                    K = K + 1
                     KD = KD + 1
                     If N > N1 Then
-                        NPrefer(Kind) = 0
+                        NPrefer(K) = 0
                     Else
-                        NPrefer(Kind) = Lcomp(KD)
+                        NPrefer(K) = Lcomp(KD)
                     End If
                     If istage > 0 Then
                         If N > N1 Then
-                            Efb(Kind) = 0
+                            Efb(K) = 0
                         Else
-                            Efb(Kind) = Tf(Lcomp(KD))
+                            Efb(K) = Tf(Lcomp(KD))
                         End If
                     End If
                 Next
@@ -927,8 +927,8 @@ Public Class CompFEM3Cal4
     ''' </summary>
     Private Sub ElemMatrixBar2(ByVal ie As Integer)
         Dim N, M, L, K1, N1 As Integer
-        Dim Kind, NvarB, KD As Integer
-        Kind = 0
+        Dim K, NvarB, KD As Integer
+        K = 0
         For M = 1 To 2
             L = NNelemC(ie, M)
             If KindEC(ie) < 3 Then
@@ -941,21 +941,21 @@ Public Class CompFEM3Cal4
                 End If
                 KD = NvarPSum(Kcomp(L) - 1)
                 For N = 1 To K1
-                    Kind = Kind + 1
+                    K = K + 1
                     KD = KD + 1
-                    NPrefer(Kind) = Lcomp(KD)
+                    NPrefer(K) = Lcomp(KD)
                 Next
             Else
                 NvarB = 12
                 KD = NvarPSum(Kcomp(L) - 1)
                 N1 = NvarP(Kcomp(L))
                 For N = 1 To 6
-                    Kind = Kind + 1
+                    K = K + 1
                     KD = KD + 1
                     If N > N1 Then
-                        NPrefer(Kind) = 0
+                        NPrefer(K) = 0
                     Else
-                        NPrefer(Kind) = Lcomp(KD)
+                        NPrefer(K) = Lcomp(KD)
                     End If
                 Next
             End If
@@ -985,22 +985,22 @@ Public Class CompFEM3Cal4
     Private Sub EquaCalc(ByVal cbuf() As Double, ByRef xanswer As Double, _
                          ByVal xleft As Double, ByVal xright As Double)
         Dim ic, ICmax As Integer
-        Dim cc, centa, buf, centb As Double
+        Dim cc, Delta, buf, bb As Double
         buf = EquaValue(cbuf, xanswer)
-        centa = Math.Abs(buf) * 0.000001
+        Delta = Math.Abs(buf) * 0.000001
         ICmax = 100
         ic = 0
         Do
-            centb = EquaValue(cbuf, xleft)
+            bb = EquaValue(cbuf, xleft)
             cc = EquaValue(cbuf, xright)
-            buf = cc - centb
+            buf = cc - bb
             ' Equal end values, including a zero-width bracket, return xleft without dividing by
             ' zero.
             If buf = 0 Then
                 xanswer = xleft
                 Exit Sub
             End If
-            xanswer = (xleft * cc - xright * centb) / buf
+            xanswer = (xleft * cc - xright * bb) / buf
             buf = EquaValue(cbuf, xanswer)
             If buf * cc > 0 Then
                 xright = xanswer
@@ -1008,7 +1008,7 @@ Public Class CompFEM3Cal4
                 xleft = xanswer
             End If
             ic = ic + 1
-        Loop Until Math.Abs(buf) < centa Or ic = ICmax
+        Loop Until Math.Abs(buf) < Delta Or ic = ICmax
     End Sub
     ''' <summary>
     ''' Evaluates x³ + cbuf(2)x² + cbuf(1)x + cbuf(0). With cbuf = (−6, 11, −6) and x = 2 it gives 8
