@@ -322,10 +322,10 @@ Public Class CompFEM3Cal5
         '
         M = CompFEM3Com.NumMatC(ie)
         Dim E, F, F1, G, G1, G2 As Double
-        Dim C, CA, CIP, CIY, CIZ, L1, L2, L3 As Double
+        Dim C, CA, Dens, CIY, CIZ, L1, L2, L3 As Double
         C = CompFEM3Com.DataMatC(M, 1)
         CA = CompFEM3Com.DataMatC(M, 2)
-        CIP = CompFEM3Com.DataMatC(M, 3)
+        Dens = CompFEM3Com.DataMatC(M, 3)
         A = CompFEM3Com.DataMatC(M, 4)
         CIY = CompFEM3Com.DataMatC(M, 5)
         CIZ = CompFEM3Com.DataMatC(M, 6)
@@ -431,7 +431,7 @@ Public Class CompFEM3Cal5
 
     ''' <summary>
     ''' Stiffness of a beam with one end's bending rotations released; KindEC 3 releases node 1 and
-    ''' KindEC 4 releases node 2. KindEC is reused as Nvar to pick the pattern, and the matrix is
+    ''' KindEC 4 releases node 2. KindEC is reused as Ncase to pick the pattern, and the matrix is
     ''' always 12 x 12. The released end's rows 5 and 6 (kind 3) or 11 and 12 (kind 4) receive only
     ''' the small clamped share added below.
     ''' </summary>
@@ -439,18 +439,18 @@ Public Class CompFEM3Cal5
         '
         '           バーの場合の係数マトリックスの設定
         Dim Eps As Single
-        Dim Ik, Il, M, Nvar As Integer
+        Dim Ik, Il, M, Ncase As Integer
         Dim A As Double
 
         Eps = 0.999
         '
-        Nvar = CompFEM3Com.KindEC(ie)
+        Ncase = CompFEM3Com.KindEC(ie)
         M = CompFEM3Com.NumMatC(ie)
         Dim E, F, F1, G, G1, G2 As Double
-        Dim C, CA, CIP, CIY, CIZ, L1, L2, L3 As Double
+        Dim C, CA, Dens, CIY, CIZ, L1, L2, L3 As Double
         C = CompFEM3Com.DataMatC(M, 1)
         CA = CompFEM3Com.DataMatC(M, 2)
-        CIP = CompFEM3Com.DataMatC(M, 3)
+        Dens = CompFEM3Com.DataMatC(M, 3)
         A = CompFEM3Com.DataMatC(M, 4)
         CIY = CompFEM3Com.DataMatC(M, 5)
         CIZ = CompFEM3Com.DataMatC(M, 6)
@@ -462,7 +462,7 @@ Public Class CompFEM3Cal5
         E = C * A / G
         Dim L4, L5, L6, L7 As Double
         L5 = F1 * F / G
-        If Nvar = 2 Then
+        If Ncase = 2 Then
             L1 = 12.0 * C * CIZ / G2
             L2 = 6.0 * C * CIZ / G1
             L3 = 12.0 * C * CIY / G2
@@ -485,7 +485,7 @@ Public Class CompFEM3Cal5
         CompFEM3Com.Ek(1, 7) = -E
         CompFEM3Com.Ek(7, 1) = -E
         CompFEM3Com.Ek(7, 7) = E
-        Select Case Nvar
+        Select Case Ncase
             Case 3
                 CompFEM3Com.Ek(2, 2) = L1
                 CompFEM3Com.Ek(2, 8) = -L1
@@ -1444,7 +1444,7 @@ Public Class CompFEM3Cal5
         '
         '   重量荷重の設定
         Dim Ini, Ip, L As Integer
-        Dim T, Q, R0, Rm, SUM, Volume As Double
+        Dim T, Q, R0, Rm, SUM, SUMN As Double
         Dim N, I, J, K As Integer
         Dim V As Integer
         Dim Ga, Gb, R1, R2, R3 As Double
@@ -1473,7 +1473,7 @@ Public Class CompFEM3Cal5
                 Next J
                 '
                 SUM = 0.0
-                Volume = 0.0
+                SUMN = 0.0
                 V = 0
                 ' 積分点１に関するｄｏ再帰
                 For N = 1 To CompFEM3Com.Ngaus
@@ -1494,7 +1494,7 @@ Public Class CompFEM3Cal5
                                 SUM += R0
                                 For J = 1 To 20
                                     Rm = R0 * CompFEM3Com.Shape(J) * CompFEM3Com.Shape(J)
-                                    Volume += Rm
+                                    SUMN += Rm
                                     SF(J) += Rm
                                 Next J
                             End If
@@ -1503,10 +1503,10 @@ Public Class CompFEM3Cal5
                 Next N
                 '
                 '   重量荷重の節点への配分
-                If CompFEM3Com.KindGravC > 0 And Not (Volume = 0.0) Then
-                    ' Volume here is Σ∫ρ·N_j²dV, not the volume. Example: SUM = 100 and Volume =
+                If CompFEM3Com.KindGravC > 0 And Not (SUMN = 0.0) Then
+                    ' SUMN here is Σ∫ρ·N_j²dV, not the volume. Example: SUM = 100 and SUMN =
                     ' 25 give Q = 4, so a node with SF = 2 receives 8 times the gravity factor.
-                    Q = SUM / Volume
+                    Q = SUM / SUMN
                     For J = 1 To 20
                         R0 = SF(J) * Q
                         Ip = CompFEM3Com.NNelemC(I, J)
@@ -2978,7 +2978,7 @@ Public Class CompFEM3Cal5
         'Solveing stage 1
         Dim g As Graphics = PictureBox2.CreateGraphics
         Dim Fnt As New Font("ＭＳ ゴシック", 9)
-        Dim Drushes As Brush = New SolidBrush(Color.Black)
+        Dim Newbrush As Brush = New SolidBrush(Color.Black)
         Dim pressa As Single, ND1 As Single, ND2 As Single
         Dim tima As String = ""
         Dim [As] As String = "ｿﾙﾊﾞｰ1 計算中   "
@@ -2987,7 +2987,7 @@ Public Class CompFEM3Cal5
         Call CompFEM3Com.TimCal(1, tima)
         [As] &= tima
         g.Clear(Color.White)
-        g.DrawString([As], Fnt, Drushes, 1, 1)
+        g.DrawString([As], Fnt, Newbrush, 1, 1)
         '
         ND2 = 0.8 : ND1 = (Neff / 10) - 0.001             '再表示間隔(N/10)
         WFx = ND1 : Mx = 0
@@ -3038,7 +3038,7 @@ Public Class CompFEM3Cal5
                 Call CompFEM3Com.TimCal(1, tima)
                 [As] &= tima
                 g.Clear(Color.White)
-                g.DrawString([As], Fnt, Drushes, 1, 1)
+                g.DrawString([As], Fnt, Newbrush, 1, 1)
 
                 '   Progressbarを利用する場合
                 ND2 -= 0.06 : pressa = 1.0 - ND2 : WFy = Fw1
@@ -3085,13 +3085,13 @@ Public Class CompFEM3Cal5
         'Solving stage 2
         Dim g As Graphics = PictureBox2.CreateGraphics
         Dim Fnt As New Font("ＭＳ ゴシック", 9)
-        Dim Drushes As Brush = New SolidBrush(Color.Black)
+        Dim Newbrush As Brush = New SolidBrush(Color.Black)
         Dim tima As String = ""
         Dim [As] As String = "ｿﾙﾊﾞｰ2 計算中   "
         Call CompFEM3Com.TimCal(1, tima)
         [As] &= tima
         g.Clear(Color.White)
-        g.DrawString([As], Fnt, Drushes, 1, 1)
+        g.DrawString([As], Fnt, Newbrush, 1, 1)
         Application.DoEvents()
         ' solving for [Tf]
         For I = 2 To Neff
@@ -3299,13 +3299,13 @@ Public Class CompFEM3Cal5
         Dim Ugx, Ugy, Ugz, Tgxy, Tgyz, Tgzx As Double
         '
         Dim Fnt As New Font("ＭＳ ゴシック", 9)
-        Dim Drushes As Brush = New SolidBrush(Color.Black)
+        Dim Newbrush As Brush = New SolidBrush(Color.Black)
         Dim tima As String = ""
         Dim [As] As String = "応力 計算中   "
         Call CompFEM3Com.TimCal(1, tima)
         [As] &= tima
         g.Clear(Color.White)
-        g.DrawString([As], Fnt, Drushes, 1, 1)
+        g.DrawString([As], Fnt, Newbrush, 1, 1)
         '
         '   テーブルデータを作成する。
         CompFEM3Com.TrSet(Tr)
@@ -3579,7 +3579,7 @@ Public Class CompFEM3Cal5
         '計算実行プログラム；CompFEM3Cal5
         Dim g As Graphics = PictureBox2.CreateGraphics
         Dim Fnt As New Font("ＭＳ ゴシック", 9)
-        Dim Drushes As Brush = New SolidBrush(Color.Black)
+        Dim Newbrush As Brush = New SolidBrush(Color.Black)
         ' Load fires before the form is first shown, so Show makes progress visible during the
         ' long run.
         Show()
@@ -3596,7 +3596,7 @@ Public Class CompFEM3Cal5
         Call CompFEM3Com.TimCal(1, tima)
         [As] &= tima
         g.Clear(Color.White)
-        g.DrawString([As], Fnt, Drushes, 1, 1)
+        g.DrawString([As], Fnt, Newbrush, 1, 1)
 
         '   軸座標のチェックと必要なら作成
         Dim xd() As Single              '節点座標（Ｘ）
@@ -3656,7 +3656,7 @@ Public Class CompFEM3Cal5
                 Call CompFEM3Com.TimCal(1, tima)
                 [As] &= tima
                 g.Clear(Color.White)
-                g.DrawString([As], Fnt, Drushes, 1, 1)
+                g.DrawString([As], Fnt, Newbrush, 1, 1)
                 If CompFEM3Com.KindEC(I) = 0 Then
                     '   立体要素の要素マトリックスの計算
                     Call ElemMatrix(I, Mx, Kr, Emod, Rnu)
