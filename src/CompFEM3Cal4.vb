@@ -1449,19 +1449,19 @@ Public Class CompFEM3Cal4
     Private Sub GLoadSet1(ByVal nx As Integer, ByVal ie As Integer)
         Dim N, I, M, L As Integer
         Dim Rb, Rc As Double
-        Dim Rmass, Rs, Ruvw As Double
+        Dim AREA, Rs, Ruvw As Double
         Dim KDsum(2), EX(3) As Integer
         Dim Eu(3), Zbuf(3) As Double
         '
         N = NumMatC(ie)
         Rs = DataMatC(N, 3)
-        Rmass = DataMatC(N, 4)
+        AREA = DataMatC(N, 4)
         If Rs > 0 Then
             For I = 1 To 2
                 L = NNelemC(ie, I)
                 KDsum(I) = NvarPSum(Kcomp(L) - 1)
             Next I
-            Rb = Rs * Rmass * RlenBar(ie)
+            Rb = Rs * AREA * RlenBar(ie)
             For I = 1 To 3
                 If GravMultiC(I) <> 0 Then
                     Rc = Rb * GravMultiC(I)
@@ -1576,7 +1576,7 @@ Public Class CompFEM3Cal4
     Private Sub GLoadSet2(ByVal nx As Integer, ByVal ie As Integer)
         Dim N, I, M, L, No, II As Integer
         Dim Ra, Rb, Rc As Double
-        Dim Rmass, Rs, Ruvw, Xgra As Double
+        Dim AREA, Rs, Ruvw, Xgra As Double
         Dim Ec2, Ec3, Ec4 As Double
         Dim KDsum(2), EX(3) As Integer
         Dim Zbuf(3), Eu(2) As Double
@@ -1584,13 +1584,13 @@ Public Class CompFEM3Cal4
         BBp = 0.999
         N = NumMatC(ie)
         Rs = DataMatC(N, 3)
-        Rmass = DataMatC(N, 4)
+        AREA = DataMatC(N, 4)
         If Rs > 0 Then
             For I = 1 To 2
                 L = NNelemC(ie, I)
                 KDsum(I) = NvarPSum(Kcomp(L) - 1)
             Next I
-            Ruvw = Rs * Rmass * RlenBar(ie)
+            Ruvw = Rs * AREA * RlenBar(ie)
             For I = 1 To 3
                 If GravMultiC(I) <> 0 Then
                     Xgra = Ruvw * GravMultiC(I)
