@@ -3360,7 +3360,7 @@ Public Class CompFEM3Cal4
                            ByVal sx As Double, ByVal sy As Double, ByVal sz As Double, _
                            ByVal txy As Double, ByVal tyz As Double, ByVal tzx As Double)
         Dim N, IC As Integer
-        Dim S1, S2, S3, S5, S6, SG, sk0, Zc, Chin, Rmax, Rmin As Double
+        Dim S1, S2, S3, S5, S6, SG, Root, Zc, Chin, Rmax, Rmin As Double
         Dim Eu(2) As Double
         Dim Zbuf(10) As Single
         Dim Cbuf As String
@@ -3414,18 +3414,18 @@ Public Class CompFEM3Cal4
         ' normal stresses and no shear, Zc = Chin and the width is 0, so EquaCalc returns the
         ' bracket end, which is then the root.
         S1 = Rmax - Rmin
-        sk0 = Chin
+        Root = Chin
         S5 = Chin
         S6 = Chin + S1
-        EquaCalc(Eu, sk0, S5, S6)
+        EquaCalc(Eu, Root, S5, S6)
         '
-        Zbuf(7) = sk0
-        sk0 = Zc
+        Zbuf(7) = Root
+        Root = Zc
         S5 = Zc - S1
         S6 = Zc
-        EquaCalc(Eu, sk0, S5, S6)
+        EquaCalc(Eu, Root, S5, S6)
         '
-        Zbuf(8) = sk0
+        Zbuf(8) = Root
         ' τmax is half the principal range and σmises is built from the six components; the sx =
         ' 100 example gives 50 and 100.
         Zbuf(9) = 0.5 * (Zbuf(7) - Zbuf(8))

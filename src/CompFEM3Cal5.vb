@@ -3426,7 +3426,7 @@ Public Class CompFEM3Cal5
         '               txy,tyz,tzx：応力成分
         Dim [As] As String, Zf(10) As Single, By As Integer, Ee(2) As Double
         Dim L, J As Integer
-        Dim Ya, Yb, Yc, Nx, Ka, Mx As Double, Max, Min As Double
+        Dim Ya, Yb, Yc, Nx, Ka, Rright As Double, Root, Rleft As Double
         '
         '       Zf(1～3)  :直応力
         '       Zf(4～6)  :剪断応力
@@ -3480,17 +3480,17 @@ Public Class CompFEM3Cal5
         ' e.g. sx = sy = sz = p returns p.
         Ka = Ya - Yb
         ' The arguments are xanswer, xleft and xright in that order, so the result comes back in
-        ' Max. The largest root is searched in [Nx, Nx + Ka].
-        Max = Nx : Min = Nx : Mx = Nx + Ka
-        Call EquaCalc(Ee, Max, Min, Mx) '最大主応力の計算
-        Zf(7) = Max
+        ' Root. The largest root is searched in [Nx, Nx + Ka].
+        Root = Nx : Rleft = Nx : Rright = Nx + Ka
+        Call EquaCalc(Ee, Root, Rleft, Rright) '最大主応力の計算
+        Zf(7) = Root
         '   最小主応力(Zf(8）の計算
-        Max = Yc
-        ' The smallest root is searched in [Yc - Ka, Yc], and the result again comes back in Max.
-        Min = Yc - Ka
-        Mx = Yc
-        Call EquaCalc(Ee, Max, Min, Mx) '最小主応力の計算
-        Zf(8) = Max
+        Root = Yc
+        ' The smallest root is searched in [Yc - Ka, Yc], and the result again comes back in Root.
+        Rleft = Yc - Ka
+        Rright = Yc
+        Call EquaCalc(Ee, Root, Rleft, Rright) '最小主応力の計算
+        Zf(8) = Root
         '   主剪断応力
         Zf(9) = 0.5 * (Zf(7) - Zf(8))
         '   mises応力の計算
