@@ -12,10 +12,10 @@ Partial Module CompFEM3Com
     Sub DataCheck(ByVal kdisp As Integer, ByRef num As Integer)
         Dim herr() As String
         Dim herr1, herr2, hmsg As String
-        Dim i, j, k, l, m, klast As Integer
+        Dim j, k, l, m, klast As Integer
         Dim kdir() As Integer
         Dim kindel() As Integer
-        Dim ns1, ns2, mp, matno, nodeno1, nodeno2, kind As Integer
+        Dim ns2, matno, nodeno1, nodeno2, kind As Integer
         Dim dd, dx, dy, dz As Single
         Dim sv As String
 
@@ -690,7 +690,7 @@ Partial Module CompFEM3Com
     Sub DfileInfU(ByVal kind As Integer, ByVal fxx As String, ByRef kh As Integer)
         Dim hstr, msg As String
         Dim s() As String
-        Dim mtype, etype As Integer
+        Dim etype As Integer
 
         kh = 0
         Using fs As New StreamReader(fxx)

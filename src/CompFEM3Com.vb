@@ -65,8 +65,8 @@ Partial Module CompFEM3Com
     ''' Otherwise kh is 0. Both point sets are read from 1 to nmax.
     ''' </summary>
     Public Sub AreaCheck(ByRef kh As Integer, ByVal nmax As Integer, ByVal epsA As Single, ByRef xbuf() As Single, ByRef xbuf2() As Single, ByRef ybuf() As Single, ByRef ybuf2() As Single)
-        Dim k, j, kall, mt, k1 As Integer
-        Dim xbuf1, ybuf1, xb1, xb2, yb1, yb2, area, RlenM As Single
+        Dim k, j, kall As Integer
+        Dim xbuf1, ybuf1, xb1, xb2, yb1, yb2, area As Single
         '-- 初期値: kh=0
         kh = 0
         '-- 断面積をチェック
@@ -224,7 +224,7 @@ Label2200:
         Next k
     End Sub
     Public Sub AxisValueTreat(ByRef xbuf() As Single, ByRef ybuf() As Single, ByRef zbuf() As Single)
-        Dim rlenmaxA, ratio As Single, k, itemp, nn1, nn2, i1, i2, nth As Integer
+        Dim rlenmaxA, ratio As Single, k, itemp, nn1, i1, nth As Integer
         ' Marks every element drawable, discarding any visibility set earlier in KdrawElem.
         ReDim KdrawElem(NelemC) : For i1 = 1 To NelemC : KdrawElem(i1) = 1 : Next i1
         '-- 座標軸の数値処理
@@ -329,7 +329,7 @@ Label_3:
     ''' </summary>
     Public Sub BDatDupCheck(ByRef nd As Integer)
         '-- 境界条件の重複節点のチェック
-        Dim i, j, k, nc, ks As Integer
+        Dim i, j, k, nc As Integer
         Dim ksb() As Integer
         ReDim ksb(NboundPC)
         nd = 0
@@ -521,7 +521,7 @@ Label_100:
     ''' are added, so the deformed geometry is used.
     ''' </summary>
     Public Sub CosCalc()
-        Dim k, i, ip, iq, ks1, ks2 As Integer, rl, aval(3) As Double
+        Dim k, i, ip, iq As Integer, rl, aval(3) As Double
         '--J>0の時
         For k = 1 To NelemC
             If KindEC(k) <= 0 Then GoTo Label_100
