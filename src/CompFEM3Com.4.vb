@@ -25,7 +25,7 @@ Partial Module CompFEM3Com
                 objReader.Close()
                 Exit Sub
             End If
-            Title = CStr(objReader.ReadLine)
+            Title = objReader.ReadLine
             ' Each count is read from field 1 of its line and the label in field 0 is ignored. Only
             ' the line order has to match DfileOutCU.
             stArray = objReader.ReadLine.Split(CChar(","))
