@@ -456,17 +456,16 @@ Label_100:
     ''' current culture's number format. A file without the marker line throws at its end.
     ''' </summary>
     Public Sub CfileDispU(ByVal fxx As String, ByRef tfbuf(,) As Single)
-        Dim i, k As Integer, fm1, buf As String
+        Dim i, k As Integer, fm1 As String
         Dim bufst() As String
-        Using gr As New System.IO.StreamReader(fxx)
+        Using sr As New System.IO.StreamReader(fxx)
             Do
-                fm1 = gr.ReadLine
+                fm1 = sr.ReadLine
             Loop Until fm1 Is Nothing OrElse fm1 = "＊＊ 変位の出力１ ＊＊"
-            fm1 = gr.ReadLine
+            fm1 = sr.ReadLine
             For i = 1 To NpointC
-                fm1 = gr.ReadLine
-                buf = fm1
-                bufst = buf.Split(","c)
+                fm1 = sr.ReadLine
+                bufst = fm1.Split(","c)
                 For k = 1 To 3
                     tfbuf(i, k) = CSng(bufst(k))
                 Next k
