@@ -11,7 +11,7 @@ Partial Module CompFEM3Com
         ' With no encoding given, StreamReader reads the file as UTF-8.
         Using A1 As StreamReader = New StreamReader(fxx)
             Dim inpstr1() As String
-            inpstr1 = (A1.ReadLine()).Split(",")
+            inpstr1 = A1.ReadLine().Split(",")
             ' Both checks run before any ReDim, so rejecting a file leaves the previously loaded
             ' shared data unchanged.
             If inpstr1(0) <> "プログラム名" Then
@@ -172,7 +172,7 @@ Partial Module CompFEM3Com
                 inpstr1 = A1.ReadLine.Split(",")
                 ' Fourteen constants are read from columns 1 to 14, which fills the second dimension
                 ' of DataMatC.
-                For i = 1 To 15 - 1
+                For i = 1 To 14
                     DataMatC(j, i) = CSng(inpstr1(i))
                 Next
             Next
@@ -235,7 +235,7 @@ Partial Module CompFEM3Com
         Dim i, j, k, n, ii, iC As Integer
         Using A1 As StreamReader = New StreamReader(fxx)
             Dim inpstr1() As String
-            inpstr1 = (A1.ReadLine()).Split(",")
+            inpstr1 = A1.ReadLine().Split(",")
             If inpstr1(0) <> "プログラム名" Then
                 MsgBox("本ソフトのUTF-8データファイルとは違います！", , "データエラー")
                 A1.Close()
