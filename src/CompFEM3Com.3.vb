@@ -698,7 +698,7 @@ Partial Module CompFEM3Com
             ' Fields are comma separated: s(0) is the label and s(1) the value. A comma is
             ' added, so an empty file or a first line without one still has an s(1) and gets kh -1.
             s = (hstr & ",").Split(","c)
-            If s(0) = ("プログラム名") Then
+            If s(0) = "プログラム名" Then
                 If s(1) = "CompFEM3D" Then
                     kh = 0
                 ElseIf s(1) = "FEM3D" Then
