@@ -12,10 +12,10 @@ Partial Module CompFEM3Com
     Sub DataCheck(ByVal kdisp As Integer, ByRef num As Integer)
         Dim herr() As String
         Dim herr1, herr2, hmsg As String
-        Dim i, j, k, l, m, klast As Integer
+        Dim j, k, l, m, klast As Integer
         Dim kdir() As Integer
         Dim kindel() As Integer
-        Dim ns1, ns2, mp, matno, nodeno1, nodeno2, kind As Integer
+        Dim ns2, matno, nodeno1, nodeno2, kind As Integer
         Dim dd, dx, dy, dz As Single
         Dim sv As String
 
@@ -690,7 +690,7 @@ Partial Module CompFEM3Com
     Sub DfileInfU(ByVal kind As Integer, ByVal fxx As String, ByRef kh As Integer)
         Dim hstr, msg As String
         Dim s() As String
-        Dim mtype, etype As Integer
+        Dim etype As Integer
 
         kh = 0
         Using fs As New StreamReader(fxx)
@@ -698,7 +698,7 @@ Partial Module CompFEM3Com
             ' Fields are comma separated: s(0) is the label and s(1) the value. A comma is
             ' added, so an empty file or a first line without one still has an s(1) and gets kh -1.
             s = (hstr & ",").Split(","c)
-            If s(0) = ("プログラム名") Then
+            If s(0) = "プログラム名" Then
                 If s(1) = "CompFEM3D" Then
                     kh = 0
                 ElseIf s(1) = "FEM3D" Then
