@@ -128,7 +128,7 @@ Partial Module CompFEM3Com
         ch(0) = 1.001 : ch(1) = 1.05
         chm(0) = -0.001 : chm(1) = -0.05
         ic = 0
-        Dim icsearch, kelem, kp As Integer
+        Dim icsearch, kpass, kp As Integer
         Dim ra, rb As Single
         Dim xe1, xe2, ye1, ye2, ze1, ze2 As Single
         For k As Integer = 1 To 20
@@ -185,7 +185,7 @@ Partial Module CompFEM3Com
             s = 0.2
             t = 0.2
             u = 0.2
-            KHSolver(kelem, 100, ra, rb, s, t, u, xb, yb, zb)
+            KHSolver(kpass, 100, ra, rb, s, t, u, xb, yb, zb)
             ' The point is accepted when s, t and u all lie strictly inside ±ch(klevel):
             ' ±1.001 at klevel 0 and ±1.05 at klevel 1.
             If s > -ch(klevel) And s < ch(klevel) Then
@@ -227,7 +227,6 @@ Partial Module CompFEM3Com
     ''' </summary>
     Public Sub ElemRelation(ByRef icc As Integer, ie As Integer, ib As Integer)
         Dim k, kk, npa As Integer
-thisline:
         For k = 1 To 7 Step 2
             npa = NNelemC(ie, k)
             For kk = 1 To 7 Step 2
@@ -260,7 +259,7 @@ thisline:
         Next k
     End Sub
     Public Sub ElemSearch(ByRef k1 As Integer, ByRef k2 As Integer, ByRef xsb() As Single, ByRef ysb() As Single)
-        Dim icmode, kk, ke, kp1, kdm, kpm As Integer
+        Dim kk, ke, kp1, kdm, kpm As Integer
         Dim ks1, ks2 As Integer
         Dim dp1, dp2 As Single
         Dim kdrawe(NelemC) As Integer
@@ -332,7 +331,7 @@ thisline:
     ''' </summary>
     Public Sub ElemSearch3(ByRef nd As Integer)
         Dim dsm(2) As Single, dsmax(2) As Single
-        Dim kdm, ke, kp, kw, ksf As Integer
+        Dim ke, kp, kw, ksf As Integer
         Dim dp1, dp2 As Single
         For ke = 1 To NelemC
             For kw = 1 To 6
@@ -638,7 +637,7 @@ thisline:
     End Sub
     Public Sub InnerCheck2(k1 As Integer, k2 As Integer)
         Dim ksch(2 * 4) As Integer
-        Dim ke, k, ks, kp, ksb, kpb, kpc, kpd, kk, pp As Integer
+        Dim ke, ks, kp, ksb, kpb, kpc, kpd, kk, pp As Integer
         Dim klem, knuma, kdlcnt As Integer
         klem = 6 : knuma = 4 : kdlcnt = 2 * 4 - 1
         ' There are twelve edge slots per element. KSideLine gives the slot of each of a
@@ -723,9 +722,7 @@ thisline:
     ''' is used only in the message.
     ''' </summary>
     Public Sub JacobElem(ie As Integer, kgaus As Integer, numg As Integer, ByRef dj As Double)
-        Dim ibase As Integer
         Dim s, d As Double
-thisline:
         For i As Integer = 1 To 3 Step 1
             For j As Integer = 1 To 3
                 RinvJ(i, j) = 0.0
@@ -776,10 +773,7 @@ thisline:
 
         ' A zero or negative volume shows the message, then End stops the whole application.
         If dj <= 0.0 Then
-thislineaa:
-            Dim acd As String
-            acd = "計算実行エラー"
-            MsgBox("要素" & LTrim(Str(ie)) & "（ガウス点" & LTrim(Str(numg)) & "）でヤコビアン体積が負か０になりました。", MsgBoxStyle.OkOnly, acd)
+            MsgBox("要素" & LTrim(Str(ie)) & "（ガウス点" & LTrim(Str(numg)) & "）でヤコビアン体積が負か０になりました。", MsgBoxStyle.OkOnly, "計算実行エラー")
             End
         End If
         ' Example: RJmat = diag(2, 2, 2) gives RinvJ = diag(4, 4, 4) and dj = 8, so Dx(j) =
@@ -805,7 +799,7 @@ thislineaa:
     ''' they must lie in 1..20.
     ''' </summary>
     Public Sub JacobElem2(ie As Integer, numg As Integer, ByRef dj As Double, knode() As Integer)
-        Dim s, d As Double
+        Dim d As Double
         Dim kload As Integer
         For i As Integer = 1 To 3 Step 1
             For j As Integer = 1 To 3
