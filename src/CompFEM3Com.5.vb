@@ -405,10 +405,10 @@ Partial Module CompFEM3Com
         MsgBox(cc, Microsoft.VisualBasic.MsgBoxStyle.OkOnly, "データエラー")
     End Sub
     Public Sub EyeCheck(k1 As Integer, k2 As Integer, ByRef xmb() As Single, ByRef ymb() As Single, ByRef zmb() As Single)
-        Dim sfem(3) As Single
-        Dim an(3) As Single
+        Dim xa(3) As Single
+        Dim za(3) As Single
         Dim xmav(3) As Single, ymav(3) As Single
-        Dim vna(3) As Single
+        Dim ya(3) As Single
         Dim k, kd, ks, ksp, klem, ksu, knum As Integer
         Dim pab, pbb, pcb, pvb, pwb, pyb, pzb As Single
         klem = 6
@@ -430,23 +430,23 @@ Partial Module CompFEM3Com
                                 pyb += ymb(ksp)
                                 pzb = pzb + zmb(ksp) - Eyeh
                                 If k = 2 Then
-                                    sfem(2) = xmb(ksp)
-                                    vna(2) = ymb(ksp)
-                                    an(2) = zmb(ksp) - Eyeh
+                                    xa(2) = xmb(ksp)
+                                    ya(2) = ymb(ksp)
+                                    za(2) = zmb(ksp) - Eyeh
                                 ElseIf k = 4 Then
-                                    sfem(3) = xmb(ksp)
-                                    vna(3) = ymb(ksp)
-                                    an(3) = zmb(ksp) - Eyeh
+                                    xa(3) = xmb(ksp)
+                                    ya(3) = ymb(ksp)
+                                    za(3) = zmb(ksp) - Eyeh
                                 End If
                             Next k
-                            sfem(1) = pwb / knum
-                            vna(1) = pyb / knum
-                            an(1) = pzb / knum
+                            xa(1) = pwb / knum
+                            ya(1) = pyb / knum
+                            za(1) = pzb / knum
                             ' This is the view vector from the face centre to the eye. After
                             ' Eyeh is subtracted from z, the eye sits at (0, -Rlenmodel, 0).
-                            pab = -sfem(1)
-                            pbb = -(Rlenmodel + vna(1))
-                            pcb = -an(1)
+                            pab = -xa(1)
+                            pbb = -(Rlenmodel + ya(1))
+                            pcb = -za(1)
                             pvb = Math.Sqrt(CDbl(pab * pab + pbb * pbb + pcb * pcb))
                             xmav(1) = pab / pvb
                             xmav(2) = pbb / pvb
@@ -454,12 +454,12 @@ Partial Module CompFEM3Com
                             ' The face normal is the cross product of (point 2 − centre) and
                             ' (point 4 − centre). Its sign depends on the point order that
                             ' SurfaceSet returns.
-                            pab = (vna(2) - vna(1)) * (an(3) - an(1))
-                            pab -= (an(2) - an(1)) * (vna(3) - vna(1))
-                            pbb = (an(2) - an(1)) * (sfem(3) - sfem(1))
-                            pbb -= (sfem(2) - sfem(1)) * (an(3) - an(1))
-                            pcb = (sfem(2) - sfem(1)) * (vna(3) - vna(1))
-                            pcb -= (vna(2) - vna(1)) * (sfem(3) - sfem(1))
+                            pab = (ya(2) - ya(1)) * (za(3) - za(1))
+                            pab -= (za(2) - za(1)) * (ya(3) - ya(1))
+                            pbb = (za(2) - za(1)) * (xa(3) - xa(1))
+                            pbb -= (xa(2) - xa(1)) * (za(3) - za(1))
+                            pcb = (xa(2) - xa(1)) * (ya(3) - ya(1))
+                            pcb -= (ya(2) - ya(1)) * (xa(3) - xa(1))
                             pvb = Math.Sqrt(CDbl(pab * pab + pbb * pbb + pcb * pcb))
                             ymav(1) = pab / pvb
                             ymav(2) = pbb / pvb
