@@ -208,7 +208,6 @@ fin:
         Dim np As Integer
         Dim nf As Integer
         Dim lx As Integer
-        Dim lmax As Integer
         Dim x As Single
 
         Dim ns(10) As Integer
@@ -245,8 +244,7 @@ fin:
             ' p in the run is nsort(kp + p - 1).
             ns1(np) = np
             i = nsort(l)
-            lmax = kbuf(2)
-            Select Case lmax
+            Select Case kbuf(2)
                 Case 1
                     work1(np) = xbuf(i)
                 Case 2
