@@ -7,10 +7,6 @@ Imports System.IO
 
 Partial Module CompFEM3Com
 
-#Region "Global Variables (CompFEM3D.vb)"
-
-#End Region
-
     ''' <summary>
     ''' 20-node brick in natural coordinates s, t, u, each in -1..1. Nodes 1-8 lie on u = +1 (odd at
     ''' corners, even at edge midpoints), 9-12 on edges at u = 0, and 13-20 on u = -1. Shape, Ds, Dt
@@ -18,7 +14,7 @@ Partial Module CompFEM3Com
     ''' </summary>
     Public Sub ShapeFunc(ByVal kind As Integer, ByVal s As Double, ByVal t As Double, ByVal u As Double)
         'Shape function for 20 points solid element
-        Dim ss1, ss2, ss3, tt1, tt2, tt3, uu1, uu2, uu3, s2, t2, u2 As Double
+        Dim ss1, ss2, ss3, tt1, tt2, tt3, uu1, uu2, uu3 As Double
         ss1 = 1.0# + s : ss2 = 1.0# - s : ss3 = 1.0# - s * s
         tt1 = 1.0# + t : tt2 = 1.0# - t : tt3 = 1.0# - t * t
         uu1 = 1.0# + u : uu2 = 1.0# - u : uu3 = 1.0# - u * u
@@ -303,7 +299,7 @@ Partial Module CompFEM3Com
     ''' </summary>
     Public Sub SurfPileCheck(ByVal nb As Integer)
         'Surface to surface,
-        Dim ip, ie, is1, jp, je, is2, n, m1, m2 As Integer
+        Dim ip, ie, is1, jp, is2, n, m1 As Integer
         Dim i1, k2, kb, kc As Integer
         Dim ks1, ks2 As Integer
         Dim k1buf(8) As Integer
@@ -354,7 +350,7 @@ Partial Module CompFEM3Com
                 Call RangeCheck(kb, CSng(0.001 * y), wz2, wz12, wy2, wy12)
 
                 If kb = 0 Then
-                    Call AreaCheck(kb, nw, CSng(wbuf), wz1, wz11, wy1, wy11)
+                    Call AreaCheck(kb, nw, wbuf, wz1, wz11, wy1, wy11)
                     If kb > 0 Then
                         Call DistComp(kc, k1buf) 'Line pile check
                         ' kc = 0 drops face jp and goes on to the next jp. Otherwise face ip is
@@ -462,9 +458,7 @@ Partial Module CompFEM3Com
     ''' since that start. Timst is set only here, so a start call must come first.
     ''' </summary>
     Public Sub TimCal(ByRef ktim As Integer, ByRef timn As String)
-        Dim ht, nt As Integer
-        Dim t As String
-        Dim tf1, tf2 As Date
+        Dim tf2 As Date
         Dim kt, hour, min, sec As Single
 
         tf2 = VB.Now
@@ -770,7 +764,7 @@ Partial Module CompFEM3Com
     End Sub
 
     Public Sub TmpFileIn()
-        Dim fn, cbuf As String
+        Dim fn As String
         fn = DirOpen & "\CompFEM3D.tmp"
         ' Any error, such as a missing file, is ignored and Fm and Fy keep their values. A file
         ' with fewer than two lines gives Nothing for the missing ones.
@@ -783,7 +777,7 @@ Partial Module CompFEM3Com
     End Sub
 
     Public Sub TmpFileOut()
-        Dim fn, cbuf As String
+        Dim fn As String
         fn = DirOpen & "\CompFEM3D.tmp"
         ' The file is overwritten each time; errors here are not caught and reach the caller.
         Dim sw As New StreamWriter(fn)
