@@ -304,9 +304,9 @@ Partial Module CompFEM3Com
         Dim ks1, ks2 As Integer
         Dim k1buf(8) As Integer
         Dim kebuf(nb), ksbuf(nb) As Integer
-        Dim wz1(8), wy1(8), wz2(2), wy2(2) As Single
-        Dim wz11(8), wy11(8), wz12(2), wy12(2) As Single
-        Dim y, z, wbuf As Single  'Distance from o point on the screen
+        Dim wx1(8), wy1(8), wx2(2), wy2(2) As Single
+        Dim wx11(8), wy11(8), wx12(2), wy12(2) As Single
+        Dim x, y, wbuf As Single  'Distance from o point on the screen
         Dim nw As Integer
         nw = 8                        'Plane 8 point data
 
@@ -329,12 +329,12 @@ Partial Module CompFEM3Com
             ' goes into k1buf so KsurfPoint is not overwritten while face ip is being compared.
             Call SurfaceSet(is1, ks1, KsurfPoint) 'Each surface set
             For i1 = 1 To nw                    'on screen
-                ' The wz arrays take Xscreen values and the wy arrays take Yscreen values.
-                n = KsurfPoint(i1) : wz1(i1) = Xscreen(n) : wy1(i1) = Yscreen(n)
+                ' The wx arrays take Xscreen values and the wy arrays take Yscreen values.
+                n = KsurfPoint(i1) : wx1(i1) = Xscreen(n) : wy1(i1) = Yscreen(n)
             Next
-            Call AxisCheckSet(nw, wz2, wy2, wz1, wy1)
-            y = wy2(2) - wy2(1) : z = wz2(2) - wz2(1)
-            If z > y Then y = z
+            Call AxisCheckSet(nw, wx2, wy2, wx1, wy1)
+            y = wy2(2) - wy2(1) : x = wx2(2) - wx2(1)
+            If x > y Then y = x
             ' The tolerance scales with the larger screen span of face ip. A span of 500 gives 0.5
             ' for RangeCheck and its square, 0.25, for AreaCheck.
             wbuf = 0.001 * y : wbuf = wbuf * wbuf
@@ -344,13 +344,13 @@ Partial Module CompFEM3Com
                 ks2 = ksbuf(jp)
                 Call SurfaceSet(is2, ks2, k1buf)
                 For i1 = 1 To nw
-                    m1 = k1buf(i1) : wz11(i1) = Xscreen(m1) : wy11(i1) = Yscreen(m1)
+                    m1 = k1buf(i1) : wx11(i1) = Xscreen(m1) : wy11(i1) = Yscreen(m1)
                 Next
-                Call AxisCheckSet(nw, wz12, wy12, wz11, wy11)
-                Call RangeCheck(kb, CSng(0.001 * y), wz2, wz12, wy2, wy12)
+                Call AxisCheckSet(nw, wx12, wy12, wx11, wy11)
+                Call RangeCheck(kb, CSng(0.001 * y), wx2, wx12, wy2, wy12)
 
                 If kb = 0 Then
-                    Call AreaCheck(kb, nw, wbuf, wz1, wz11, wy1, wy11)
+                    Call AreaCheck(kb, nw, wbuf, wx1, wx11, wy1, wy11)
                     If kb > 0 Then
                         Call DistComp(kc, k1buf) 'Line pile check
                         ' kc = 0 drops face jp and goes on to the next jp. Otherwise face ip is
