@@ -637,9 +637,9 @@ Partial Module CompFEM3Com
     ByVal kind As Integer, _
     ByVal n1 As Integer)
         '
-        Dim ii, NN, KEnew As Integer
+        Dim ii, KEnew As Integer
         Dim jj, L, KS, Ncolor As Integer
-        Dim Xd1, Yd1, Rny, Rnx, X1, Y1 As Single
+        Dim Rny, Rnx, X1, Y1 As Single
         Dim xx(2), yy(2) As Single
         Dim PColor As Color
         Dim SolidPen As New Pen(Color.Black, 4)
@@ -852,7 +852,7 @@ Partial Module CompFEM3Com
             ' This is the distance from the cylinder axis. For example, with case 1, A = 0, B = 0
             ' and the point (3, 4, z), sc = 5, so the point is inside the shell when Rrange(1) <=
             ' 5 <= Rrange(2).
-            Dim sc As Single = Math.Sqrt(CSng(xc * xc + yc * yc))
+            Dim sc As Single = Math.Sqrt(xc * xc + yc * yc)
             If sc < Rrange(1) Or sc > Rrange(2) Then ic = 1
         End If
     End Sub
