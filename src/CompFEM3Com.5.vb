@@ -330,7 +330,6 @@ Partial Module CompFEM3Com
     ''' The corner order rule is the same as in ElemSearch.
     ''' </summary>
     Public Sub ElemSearch3(ByRef nd As Integer)
-        Dim dsm(2) As Single, dsmax(2) As Single
         Dim ke, kp, kw, ksf As Integer
         Dim dp1, dp2 As Single
         For ke = 1 To NelemC
