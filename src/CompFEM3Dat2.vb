@@ -1,6 +1,3 @@
-Imports System.Windows.Forms
-Imports Microsoft.VisualBasic
-
 ''' <summary>
 ''' Input grid that shows one data stage at a time, chosen by KStage (0–9). Each stage has a Disp
 ''' method that builds a string table from the shared arrays and binds it, and a Store method that
@@ -22,7 +19,7 @@ Public Class CompFEM3Dat2
 
     Private Sub BDatDisp()
         '諸物性の入力
-        Dim KposY, KposR, KposG, XS, YS As String
+        Dim XS, YS As String
         Dim I, J, JS As Integer
         Dim TblX As New System.Data.DataTable
 
@@ -138,7 +135,7 @@ Public Class CompFEM3Dat2
 
     Private Sub BSDatDisp()
         '境界条件面データの入力
-        Dim KposY, KposR, KposG, XS, YS As String
+        Dim XS, YS As String
         Dim I, J, JS As Integer
         Dim TblX As New System.Data.DataTable
 
@@ -280,7 +277,7 @@ Public Class CompFEM3Dat2
 
     Private Sub CancelTreat()
         'データのコピーをキャンセル
-        Dim I, J, K, Itemp, JS As Integer
+        Dim I, J, Itemp, JS As Integer
         Dim IendD As Integer ' 行の上限
         Dim JendD As Integer ' 列の上限
 
@@ -574,7 +571,6 @@ Public Class CompFEM3Dat2
 
     Private Sub FDatDisp()
         '節点荷重データの入力
-        Dim KposY As String
         Dim I, J As Integer
         Dim Tbl As New System.Data.DataTable
         '画面の説明
@@ -704,7 +700,7 @@ Public Class CompFEM3Dat2
 
     Private Sub HDatDisp()
         '表面分布荷重データの入力
-        Dim KposX, KposY As String
+        Dim KposY As String
         Dim I, J, Item, K As Integer
         Dim Tbl As New System.Data.DataTable
         '画面の説明
@@ -799,7 +795,6 @@ Public Class CompFEM3Dat2
 
     Private Sub MDatDisp()
         '材料データの入力 
-        Dim KposY As String
         Dim I, J As Integer
         Dim Tbl As New System.Data.DataTable
         '画面の説明
@@ -873,7 +868,6 @@ Public Class CompFEM3Dat2
         Dim row_data() As String           '1行の文字列
         Dim Ylast As Integer               'データ行の上限
         Dim Jdata As Integer               'データ列の上限
-        Dim IendD As Integer               '貼り付け行の上限
         Dim JendD As Integer               '貼り付け列の上限
         Dim Xkey As Single                 '行削除の印
 
@@ -1168,7 +1162,6 @@ Public Class CompFEM3Dat2
 
     Private Sub PDatDisp()
         '節点データの入力
-        Dim KposY As String
         Dim I As Integer
         Dim Tbl As New System.Data.DataTable
         '画面の説明
@@ -1471,10 +1464,10 @@ Public Class CompFEM3Dat2
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
         '一括コピー
         '座標値を一括して、定数で掛ける
-        Dim I, J, K, Itemp, NbeginC, NendC, Icopy, NcopyC, Istage As Integer
+        Dim I, J, K, NbeginC, NendC, Icopy, Istage As Integer
         Dim grid1Max As Integer ' グリッド１の最大行数
         Dim LabelX As String = ""
-        Dim Label1, Label2, Line1, Line2 As String
+        Dim Label1, Label2 As String
         Dim Msg As String
         Dim ErrorX As String = "データ入力が間違っています！"
         Dim KaigyouX As String = vbCrLf
