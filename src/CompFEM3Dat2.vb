@@ -613,19 +613,19 @@ Public Class CompFEM3Dat2
 
     Private Sub FDatStore()
         'データの取り込み、新たな入力データを取り込む
-        Dim I, J, Itemp, NboundP As Integer
+        Dim I, J, Itemp, NforceP As Integer
 
-        NboundP = 0
+        NforceP = 0
         For I = 1 To NforceC
             Itemp = I - 1
             KPforceC(I) = Val(Dtx.Rows(Itemp).Item(1))
-            If KPforceC(I) >= 0 Then NboundP = NboundP + 1 '節点番号の負数でなければカウント
+            If KPforceC(I) >= 0 Then NforceP = NforceP + 1 '節点番号の負数でなければカウント
             For J = 1 To 6
                 ForceC(I, J) = Val(Dtx.Rows(Itemp).Item(J + 1))
             Next J
         Next I
         '負数の行を詰める
-        If NboundP < NforceC Then
+        If NforceP < NforceC Then
             Dim KPforceP(NforceC) As Integer, ForceP(NforceC, 6) As Single
             '現在のデータを一時配列に格納する
             For I = 1 To NforceC
@@ -635,18 +635,18 @@ Public Class CompFEM3Dat2
                 Next J
             Next I
             '負数を除いてデータを格納する
-            NboundP = 0
+            NforceP = 0
             For I = 1 To NforceC
                 If KPforceP(I) >= 0 Then
-                    NboundP = NboundP + 1
-                    KPforceC(NboundP) = KPforceP(I)
+                    NforceP = NforceP + 1
+                    KPforceC(NforceP) = KPforceP(I)
                     For J = 1 To 6
-                        ForceC(NboundP, J) = ForceP(I, J)
+                        ForceC(NforceP, J) = ForceP(I, J)
                     Next J
                 End If
             Next I
-            Nforceb = NboundP
-            NforceC = NboundP
+            Nforceb = NforceP
+            NforceC = NforceP
         End If
 
 
@@ -874,7 +874,7 @@ Public Class CompFEM3Dat2
         ' Non-text content is refused before any store or snapshot, so the previous undo data
         ' stays usable.
         If Not Clipboard.GetDataObject.GetDataPresent(DataFormats.Text) Then
-            MsgBox("クリップボードのデータ形式が違います！", 0, "データエラー")
+            MsgBox("クリップボードのデータ形式が違います！", MsgBoxStyle.OkOnly, "データエラー")
             Exit Sub
         End If
 
@@ -1031,12 +1031,11 @@ Public Class CompFEM3Dat2
                             If L = 1 Then
                                 NrestPC(Itemp) = Val(row_data(K))  'NrestPC
                             Else
-                                JS = L
                                 ' Each axis takes two columns. An even L is the constraint flag
                                 ' and an odd L is the forced displacement of axis Int(L/2).
                                 ' Example: L=2 goes to JdirectPC(,1), L=3 to VdirectPC(,1), and
                                 ' L=13 to VdirectPC(,6).
-                                JS = Int(JS / 2)
+                                JS = Int(L / 2)
                                 If ((L Mod 2) = 0) Then
                                     JdirectPC(Itemp, JS) = Val(row_data(K))
                                 Else
@@ -1464,10 +1463,10 @@ Public Class CompFEM3Dat2
     Private Sub Button3_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button3.Click
         '一括コピー
         '座標値を一括して、定数で掛ける
-        Dim I, J, K, NbeginC, NendC, Icopy, Istage As Integer
+        Dim I, J, K, NbeginC, NendC, Icopy As Integer
         Dim grid1Max As Integer ' グリッド１の最大行数
         Dim LabelX As String = ""
-        Dim Label1, Label2 As String
+        Dim PromptX, CopiedX As String
         Dim Msg As String
         Dim ErrorX As String = "データ入力が間違っています！"
         Dim KaigyouX As String = vbCrLf
@@ -1529,25 +1528,25 @@ Public Class CompFEM3Dat2
             GoTo endX
         End If
 
-        Label1 = "次の３項目を入力します。"                             'コメントの設定
-        Label1 = Label1 + KaigyouX + "  1)コピー元の" + LabelX        'コメントの設定
-        Label1 = Label1 + KaigyouX + "  2)コピー先の開始" + LabelX     'コメントの設定
-        Label1 = Label1 + KaigyouX + "  3)コピー先の終了" + LabelX     'コメントの設定
-        Label1 = Label1 + KaigyouX + "先ず、コピー元の" + LabelX + "を入力してください。"
-        Label1 = Label1 + KaigyouX + "終了させる場合は、-1を入れてください。"
-        Label1 = Label1 + KaigyouX
+        PromptX = "次の３項目を入力します。"                             'コメントの設定
+        PromptX = PromptX + KaigyouX + "  1)コピー元の" + LabelX        'コメントの設定
+        PromptX = PromptX + KaigyouX + "  2)コピー先の開始" + LabelX     'コメントの設定
+        PromptX = PromptX + KaigyouX + "  3)コピー先の終了" + LabelX     'コメントの設定
+        PromptX = PromptX + KaigyouX + "先ず、コピー元の" + LabelX + "を入力してください。"
+        PromptX = PromptX + KaigyouX + "終了させる場合は、-1を入れてください。"
+        PromptX = PromptX + KaigyouX
 
-        Label2 = "データをコピーしました。"
-        Label2 = Label2 + KaigyouX
+        CopiedX = "データをコピーしました。"
+        CopiedX = CopiedX + KaigyouX
 
         J = 0
         ' The loop repeats until a negative source number, a bad range or an input error. From the
         ' second pass on, the prompt starts with the "copied" note (J = 1).
         Do
             If J = 0 Then
-                Msg = Label1 + KaigyouX
+                Msg = PromptX + KaigyouX
             Else
-                Msg = Label2 + Label1
+                Msg = CopiedX + PromptX
             End If
             Msg = Msg + KaigyouX
 
@@ -1603,8 +1602,7 @@ Public Class CompFEM3Dat2
             ' The row key (node number, element number, or for stage 6 the coordinates) is not
             ' copied, only the values. Stages 4 and 7 also copy the face number. Example: source 2
             ' with range 5–8 copies row 2's values into rows 5, 6, 7 and 8.
-            Istage = KStage
-            Select Case Istage
+            Select Case KStage
                 Case 3
                     For I = NbeginC To NendC
                         For J = 1 To 6
