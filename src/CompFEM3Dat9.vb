@@ -1,7 +1,4 @@
 Imports System.IO
-Imports Microsoft.VisualBasic
-Imports System.Drawing
-Imports System.Drawing.Drawing2D
 ''' <summary>
 ''' Form that merges an added 3D model into a base model and previews both on a common scale.
 ''' </summary>
