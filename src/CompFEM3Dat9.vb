@@ -152,7 +152,7 @@ Public Class CompFEM3Dat9
         '   合成データの計算
         ' **************************
         '
-        Dim i, j, k, kf, kth, m, N1, N2 As Integer
+        Dim i, j, k, kth, m, N1, N2 As Integer
         Dim Dataw(CompFEM3Com.MpropC) As Single
         Dim NmatB(Nmat2) As Integer
         '
@@ -233,7 +233,7 @@ Public Class CompFEM3Dat9
     ''' Supports, loads, springs and gravity are kept from the base file only.
     ''' </summary>
     Private Sub DataStore1()
-        Dim i, j, k, N1, N2 As Integer
+        Dim i, j As Integer
         ReDim KindE1(CompFEM3Com.NelemC), NNelem1(CompFEM3Com.NelemC, 20), _
               NumMat1(CompFEM3Com.NelemC), _
         AngleYBar1(CompFEM3Com.NelemC), Xdata1(CompFEM3Com.NpointC), _
@@ -358,7 +358,7 @@ Public Class CompFEM3Dat9
     ''' in the added file are dropped here.
     ''' </summary>
     Private Sub DataStore2()
-        Dim i, j, k As Integer
+        Dim i, j As Integer
         ReDim KindE2(CompFEM3Com.NelemC), NNelem2(CompFEM3Com.NelemC, 20), _
               NumMat2(CompFEM3Com.NelemC), _
         AngleYBar2(CompFEM3Com.NelemC), Xdata2(CompFEM3Com.NpointC), _
@@ -499,7 +499,7 @@ Public Class CompFEM3Dat9
         '                      （補強データ）
         '***************************************************************
         Dim Fin As StreamReader
-        Dim Ktype, Nadout, nn, KNP As Integer
+        Dim Nadout, KNP As Integer
         Dim Kinput1 As Integer
         Dim WorkF As Single
         '
@@ -611,9 +611,8 @@ Public Class CompFEM3Dat9
         CompFEM3Com.KdataChange = 1
 
         ' CompFEM3D 解析用の標準データファイル（直接画面作成用）出力
-        nn = MsgBox("合成構造を解析用データファイルへ出力しますか？", _
-                    MsgBoxStyle.YesNo, "計算終了確認")
-        If nn = MsgBoxResult.Yes Then
+        If MsgBox("合成構造を解析用データファイルへ出力しますか？", _
+                    MsgBoxStyle.YesNo, "計算終了確認") = MsgBoxResult.Yes Then
             CompFEM3Com.InOut = 1
             Dim kdat As New AnalDat6
             kdat.Show()
@@ -695,11 +694,9 @@ Public Class CompFEM3Dat9
         '**********************************
         '***   作画処理
         '**********************************
-        Dim Fin As StreamReader
-        Dim Ktype, Nadout, nn, KNP As Integer
         Dim Kinput1, n, H1, H2 As Integer
         Dim S1, S2 As String
-        Dim WorkF, XMAXB, XMINB, YMAXB, YMINB, XMax1, XMin1, YMax1, YMin1, WW As Single
+        Dim WorkF, XMAXB, YMAXB, XMax1, XMin1, YMax1, YMin1, WW As Single
         Dim AxisMax1(3), AxisMin1(3), AxisMax2(3), AxisMin2(3) As Single
         '
         CompFEM3Com.Fm = TextBox1.Text
