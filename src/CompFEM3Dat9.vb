@@ -758,19 +758,18 @@ Public Class CompFEM3Dat9
             Call CompFEM3Com.AxisCheck(CompFEM3Com.KE1, CompFEM3Com.KE2, CompFEM3Com.Rlenmax, _
                  AxisMax1, AxisMin1, CompFEM3Com.Xmodel, CompFEM3Com.Ymodel, CompFEM3Com.Zmodel)
 
-            ' After the base file, its min is parked in AxisMax2 and its max in AxisMin2. The
-            ' names are reversed, but the values are used consistently below.
+            ' After the base file, its min is parked in AxisMin2 and its max in AxisMax2.
             If n = 1 Then
                 For H1 = 1 To 3
-                    AxisMax2(H1) = AxisMin1(H1)
-                    AxisMin2(H1) = AxisMax1(H1)
+                    AxisMin2(H1) = AxisMin1(H1)
+                    AxisMax2(H1) = AxisMax1(H1)
                 Next H1
             Else
                 ' Widens the added model's extents with the base's. Both extents are measured
                 ' about each model's own center, so this is the union of two centered boxes.
                 For H1 = 1 To 3
-                    If (AxisMax2(H1) < AxisMin1(H1)) Then AxisMin1(H1) = AxisMax2(H1)
-                    If (AxisMin2(H1) > AxisMax1(H1)) Then AxisMax1(H1) = AxisMin2(H1)
+                    If (AxisMin2(H1) < AxisMin1(H1)) Then AxisMin1(H1) = AxisMin2(H1)
+                    If (AxisMax2(H1) > AxisMax1(H1)) Then AxisMax1(H1) = AxisMax2(H1)
                 Next H1
                 ' Rlenmax becomes the largest side of the combined box. Rlenmaxb then fixes the
                 ' view distance for both previews.
