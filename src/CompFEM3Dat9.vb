@@ -1012,7 +1012,7 @@ Public Class CompFEM3Dat9
         '
         ' 節点番号の変更
         '
-        Dim i, j, k, Nf1, NewPT As Integer
+        Dim i, j, k, Nf1, Kmerge As Integer
         Dim X1, Y1, Z1, Sx, Sy, Sz, SSX, SSY, SSZ As Single
         ' Example: if the shortest edge over both models is 0.5, the tolerance is 0.05 per axis. A
         ' node offset by (0.04, 0.04, 0.04) merges; one offset by 0.05 on any axis does not.
@@ -1036,18 +1036,18 @@ Public Class CompFEM3Dat9
             X1 = Xdata2(i)
             Y1 = Ydata2(i)
             Z1 = Zdata2(i)
-            NewPT = 0
+            Kmerge = 0
             For j = 1 To Npoint1
                 Sx = Math.Abs(X1 - CompFEM3Com.Xdata(j))
                 Sy = Math.Abs(Y1 - CompFEM3Com.Ydata(j))
                 Sz = Math.Abs(Z1 - CompFEM3Com.Zdata(j))
                 If Sx < SSX And Sy < SSY And Sz < SSZ Then
                     Nf1 = j
-                    NewPT = 1
+                    Kmerge = 1
                     Exit For
                 End If
             Next j
-            If NewPT = 0 Then
+            If Kmerge = 0 Then
                 CompFEM3Com.NpointC = CompFEM3Com.NpointC + 1
                 CompFEM3Com.Xdata(CompFEM3Com.NpointC) = X1
                 CompFEM3Com.Ydata(CompFEM3Com.NpointC) = Y1
