@@ -1,7 +1,4 @@
 Imports System.IO
-Imports Microsoft.VisualBasic
-Imports System.Drawing
-Imports System.Drawing.Drawing2D
 ''' <summary>
 ''' Form that merges an added 3D model into a base model and previews both on a common scale.
 ''' </summary>
@@ -155,7 +152,7 @@ Public Class CompFEM3Dat9
         '   合成データの計算
         ' **************************
         '
-        Dim i, j, k, kf, kth, m, N1, N2 As Integer
+        Dim i, j, k, kth, m, N1, N2 As Integer
         Dim Dataw(CompFEM3Com.MpropC) As Single
         Dim NmatB(Nmat2) As Integer
         '
@@ -236,7 +233,7 @@ Public Class CompFEM3Dat9
     ''' Supports, loads, springs and gravity are kept from the base file only.
     ''' </summary>
     Private Sub DataStore1()
-        Dim i, j, k, N1, N2 As Integer
+        Dim i, j As Integer
         ReDim KindE1(CompFEM3Com.NelemC), NNelem1(CompFEM3Com.NelemC, 20), _
               NumMat1(CompFEM3Com.NelemC), _
         AngleYBar1(CompFEM3Com.NelemC), Xdata1(CompFEM3Com.NpointC), _
@@ -361,7 +358,7 @@ Public Class CompFEM3Dat9
     ''' in the added file are dropped here.
     ''' </summary>
     Private Sub DataStore2()
-        Dim i, j, k As Integer
+        Dim i, j As Integer
         ReDim KindE2(CompFEM3Com.NelemC), NNelem2(CompFEM3Com.NelemC, 20), _
               NumMat2(CompFEM3Com.NelemC), _
         AngleYBar2(CompFEM3Com.NelemC), Xdata2(CompFEM3Com.NpointC), _
@@ -502,7 +499,7 @@ Public Class CompFEM3Dat9
         '                      （補強データ）
         '***************************************************************
         Dim Fin As StreamReader
-        Dim Ktype, Nadout, nn, KNP As Integer
+        Dim Nadout, KNP As Integer
         Dim Kinput1 As Integer
         Dim WorkF As Single
         '
@@ -614,9 +611,8 @@ Public Class CompFEM3Dat9
         CompFEM3Com.KdataChange = 1
 
         ' CompFEM3D 解析用の標準データファイル（直接画面作成用）出力
-        nn = MsgBox("合成構造を解析用データファイルへ出力しますか？", _
-                    MsgBoxStyle.YesNo, "計算終了確認")
-        If nn = MsgBoxResult.Yes Then
+        If MsgBox("合成構造を解析用データファイルへ出力しますか？", _
+                    MsgBoxStyle.YesNo, "計算終了確認") = MsgBoxResult.Yes Then
             CompFEM3Com.InOut = 1
             Dim kdat As New AnalDat6
             kdat.Show()
@@ -698,11 +694,9 @@ Public Class CompFEM3Dat9
         '**********************************
         '***   作画処理
         '**********************************
-        Dim Fin As StreamReader
-        Dim Ktype, Nadout, nn, KNP As Integer
         Dim Kinput1, n, H1, H2 As Integer
         Dim S1, S2 As String
-        Dim WorkF, XMAXB, XMINB, YMAXB, YMINB, XMax1, XMin1, YMax1, YMin1, WW As Single
+        Dim WorkF, XMAXB, YMAXB, XMax1, XMin1, YMax1, YMin1, WW As Single
         Dim AxisMax1(3), AxisMin1(3), AxisMax2(3), AxisMin2(3) As Single
         '
         CompFEM3Com.Fm = TextBox1.Text
@@ -764,19 +758,18 @@ Public Class CompFEM3Dat9
             Call CompFEM3Com.AxisCheck(CompFEM3Com.KE1, CompFEM3Com.KE2, CompFEM3Com.Rlenmax, _
                  AxisMax1, AxisMin1, CompFEM3Com.Xmodel, CompFEM3Com.Ymodel, CompFEM3Com.Zmodel)
 
-            ' After the base file, its min is parked in AxisMax2 and its max in AxisMin2. The
-            ' names are reversed, but the values are used consistently below.
+            ' After the base file, its min is parked in AxisMin2 and its max in AxisMax2.
             If n = 1 Then
                 For H1 = 1 To 3
-                    AxisMax2(H1) = AxisMin1(H1)
-                    AxisMin2(H1) = AxisMax1(H1)
+                    AxisMin2(H1) = AxisMin1(H1)
+                    AxisMax2(H1) = AxisMax1(H1)
                 Next H1
             Else
                 ' Widens the added model's extents with the base's. Both extents are measured
                 ' about each model's own center, so this is the union of two centered boxes.
                 For H1 = 1 To 3
-                    If (AxisMax2(H1) < AxisMin1(H1)) Then AxisMin1(H1) = AxisMax2(H1)
-                    If (AxisMin2(H1) > AxisMax1(H1)) Then AxisMax1(H1) = AxisMin2(H1)
+                    If (AxisMin2(H1) < AxisMin1(H1)) Then AxisMin1(H1) = AxisMin2(H1)
+                    If (AxisMax2(H1) > AxisMax1(H1)) Then AxisMax1(H1) = AxisMax2(H1)
                 Next H1
                 ' Rlenmax becomes the largest side of the combined box. Rlenmaxb then fixes the
                 ' view distance for both previews.
@@ -1019,7 +1012,7 @@ Public Class CompFEM3Dat9
         '
         ' 節点番号の変更
         '
-        Dim i, j, k, Nf1, NewPT As Integer
+        Dim i, j, k, Nf1, Kmerge As Integer
         Dim X1, Y1, Z1, Sx, Sy, Sz, SSX, SSY, SSZ As Single
         ' Example: if the shortest edge over both models is 0.5, the tolerance is 0.05 per axis. A
         ' node offset by (0.04, 0.04, 0.04) merges; one offset by 0.05 on any axis does not.
@@ -1043,18 +1036,18 @@ Public Class CompFEM3Dat9
             X1 = Xdata2(i)
             Y1 = Ydata2(i)
             Z1 = Zdata2(i)
-            NewPT = 0
+            Kmerge = 0
             For j = 1 To Npoint1
                 Sx = Math.Abs(X1 - CompFEM3Com.Xdata(j))
                 Sy = Math.Abs(Y1 - CompFEM3Com.Ydata(j))
                 Sz = Math.Abs(Z1 - CompFEM3Com.Zdata(j))
                 If Sx < SSX And Sy < SSY And Sz < SSZ Then
                     Nf1 = j
-                    NewPT = 1
+                    Kmerge = 1
                     Exit For
                 End If
             Next j
-            If NewPT = 0 Then
+            If Kmerge = 0 Then
                 CompFEM3Com.NpointC = CompFEM3Com.NpointC + 1
                 CompFEM3Com.Xdata(CompFEM3Com.NpointC) = X1
                 CompFEM3Com.Ydata(CompFEM3Com.NpointC) = Y1
