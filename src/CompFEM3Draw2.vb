@@ -90,7 +90,6 @@ Public Class CompFEM3Draw2
     End Sub
     Private Sub BDatDispS() '節点拘束状態の表示
         Dim Kdir As Integer, name As String, name2 As String
-        Dim ip As Integer
         '
         Dim Ddt As New DataTable
         '
@@ -212,7 +211,7 @@ Public Class CompFEM3Draw2
 
     End Sub
     Private Sub BDatStoreS(ByVal kind As Integer) '節点拘束データの一括格納/削除
-        Dim ix As Integer, i2 As Integer, kx As Integer, ie As Integer, kd As Integer
+        Dim ix As Integer, i2 As Integer, kx As Integer, kd As Integer
         Dim kset As Integer
         Dim Kdir As Integer, nkd(6) As Integer, valueN(6) As Single
         Dim nrX() As Integer, jdX(,) As Integer, vdX(,) As Single
@@ -292,7 +291,7 @@ Public Class CompFEM3Draw2
 
     End Sub
     Private Sub BsetCheck() '節点拘束の既設定状態を設定
-        Dim ix As Integer, j As Integer, Ndset As Integer, indx As Integer
+        Dim ix As Integer, j As Integer, Ndset As Integer
 
         ' For KindEC 0, the picked face's eight nodes come from SurfaceSet into KsurfPoint. Other
         ' kinds compare the two NNelemC entries of the element.
@@ -358,7 +357,7 @@ Public Class CompFEM3Draw2
     End Sub
     Private Sub BSDatDisp() '面拘束データ一括表示
         Dim Kdir As Integer, name As String, name2 As String
-        Dim Nd As Integer, Ne As Integer, Nsurf As Integer
+        Dim Nd As Integer
         Dim ix As Integer, id As Integer
         '
         Dim Ddt As New DataTable
@@ -415,7 +414,7 @@ Public Class CompFEM3Draw2
     End Sub
     Private Sub BSDatStore() '面拘束データ一括格納
         Dim ib As Integer, in2 As Integer, kx As Integer, kcase As Integer
-        Dim ix As Integer, kd As Integer, Nd As Integer, Ne As Integer, Nsurf As Integer
+        Dim ix As Integer, kd As Integer, Nd As Integer
         Dim nrX(,) As Integer, jdX(,) As Integer, vdX(,) As Single
         '
         If Ndata > 0 Then
@@ -491,7 +490,7 @@ Public Class CompFEM3Draw2
 
     End Sub
     Private Sub BSDatStoreS(ByVal kind As Integer) '面拘束データの一括登録/削除
-        Dim ix As Integer, i2 As Integer, kx As Integer, ie As Integer, kd As Integer, kb As Integer, ib As Integer
+        Dim ix As Integer, kx As Integer, ie As Integer, kd As Integer, kb As Integer, ib As Integer
         Dim Ke As Integer, Ks As Integer, Ksx As Integer, kset As Integer
         Dim Kdir As Integer, nkd(3) As Integer, value(3) As Single
         Dim kbs2(,), jd2(,) As Integer, vd2(,) As Single
@@ -572,7 +571,7 @@ Public Class CompFEM3Draw2
         NboundSC = kx : NboundSb = kx
     End Sub
     Private Sub BSsetCheck() '面拘束既設の設定状況
-        Dim ib As Integer, Ks As Integer, Nset As Integer, indx As Integer
+        Dim ib As Integer, Ks As Integer, indx As Integer
 
         Ks = 0 : indx = indx
         If NboundSC > 0 Then
@@ -733,7 +732,6 @@ Public Class CompFEM3Draw2
     End Sub
     Private Sub FDatDispS() '節点荷重なし
         Dim Kdir As Integer
-        Dim ix As Integer
 
 
         Dim Ddt As New DataTable
@@ -898,7 +896,7 @@ Public Class CompFEM3Draw2
         Nforceb = kx : NforceC = kx
     End Sub
     Private Sub FsetCheck() '節点荷重の既設定状態を設定
-        Dim ix As Integer, j As Integer, Ndset As Integer, indx As Integer, kpt As Integer, Ke As Integer, Ks As Integer
+        Dim ix As Integer, j As Integer, Ndset As Integer, indx As Integer, kpt As Integer
 
         If KindEC(KmouseElem) = 0 Then
             Call SurfaceSet(KmouseElem, KmouseSurf, KsurfPoint)
@@ -1011,9 +1009,9 @@ Public Class CompFEM3Draw2
         DataGrid1.DataSource = Dtx
     End Sub
     Private Sub HDatStore() '表面分布荷重データ一括格納
-        Dim ib As Integer, in2 As Integer, kx As Integer, kcase As Integer
+        Dim ib As Integer, in2 As Integer, kcase As Integer
         Dim ix As Integer, kd As Integer
-        Dim Nf As Integer, indx As Integer
+        Dim indx As Integer
         Dim Kfs2(,) As Integer, p2(,) As Single
         '        
         If Ndata > 0 Then '面荷重データの修正
@@ -1258,11 +1256,8 @@ Public Class CompFEM3Draw2
 
     End Sub
     Private Sub SDatDispS() 'バネ節点データ一括表示
-        Dim i As Integer
         Dim strn As String
-        Dim Nsp As Integer
         Dim Kdir As Integer
-        Dim ix As Integer
 
         Dim Ddt As New DataTable
         Label1.Text = "バネ支持データの入力"
@@ -1290,7 +1285,7 @@ Public Class CompFEM3Draw2
         Dim ib As Integer, in2 As Integer, kx As Integer, kcase As Integer
         Dim ix As Integer, kd As Integer
         Dim Nsp As Integer
-        Dim nsprt() As Integer, KPSX(,) As Integer, CSX(,) As Single, FSX(,) As Single
+        Dim KPSX(,) As Integer, CSX(,) As Single, FSX(,) As Single
         '
         If Ndata > 0 Then 'バネデータの修正
             For ix = 1 To Ndata
