@@ -1,4 +1,3 @@
-Imports System.Data
 ''' <summary>
 ''' Edit dialog for one kind of data, chosen by KmouseDset: 1 element material, 2 node restraint, 3
 ''' face restraint, 4 nodal load, 5 surface load, 6 spring. With KDrawDatMod = 0 it edits the
