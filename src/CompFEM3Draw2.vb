@@ -570,17 +570,17 @@ Public Class CompFEM3Draw2
         NboundSC = kx : NboundSb = kx
     End Sub
     Private Sub BSsetCheck() '面拘束既設の設定状況
-        Dim ib As Integer, Ks As Integer, indx As Integer
+        Dim ib As Integer, Ndset As Integer, indx As Integer
 
-        Ks = 0 : indx = indx
+        Ndset = 0
         If NboundSC > 0 Then
             For ib = 1 To NboundSC
                 If KBsurfC(ib, 1) = KmouseElem And KBsurfC(ib, 2) = KmouseSurf Then
-                    Ks = 1 : indx = ib : Exit For
+                    Ndset = 1 : indx = ib : Exit For
                 End If
             Next ib
         End If
-        Ndata = Ks
+        Ndata = Ndset
         If Ndata <= 0 Then Exit Sub
         ' At most one face restraint is matched to the picked element and face; only the first one
         ' found is shown.
