@@ -1,8 +1,5 @@
 Option Explicit On
 
-Imports System
-
-Imports System.Runtime.InteropServices
 Public Class CompFEM3Menu
 
     ''' <summary>
@@ -13,7 +10,7 @@ Public Class CompFEM3Menu
     Private Sub UFileAOpen(ByVal i As Integer)
         Dim iconf As Integer
         DataStoreCheck(iconf)
-        If iconf = 7 Then Exit Sub
+        If iconf = vbNo Then Exit Sub
         Fm = UFileA(i)
         InOut = 0
         Dim AnalDat6 As New AnalDat6
@@ -104,9 +101,9 @@ Public Class CompFEM3Menu
                                 Handles menuCal0.Click
         Dim iconf As Integer
         DataStoreCheck(iconf)
-        ' A result of 7 from DataStoreCheck cancels the action before any window opens. The same
+        ' A result of vbNo from DataStoreCheck cancels the action before any window opens. The same
         ' check guards every calculation and result view and the program exit.
-        If iconf = 7 Then Exit Sub
+        If iconf = vbNo Then Exit Sub
         ' KindBatch is 0 for a single calculation and 1 for the batch run in MenuCalB_Click.
         KindBatch = 0
         Dim CompFEM3CalcInst As New CompFEM3Calc
@@ -118,7 +115,7 @@ Public Class CompFEM3Menu
                                 Handles menuContour.Click
         Dim iconf As Integer
         DataStoreCheck(iconf)
-        If iconf = 7 Then Exit Sub
+        If iconf = vbNo Then Exit Sub
         ' One CompFEM3Post form serves five menu items. KindPost is set before the form is created
         ' and picks the view: 1 contours, 2 displacement, 3 member stress, 4 rounding, 5 key
         ' values.
@@ -132,7 +129,7 @@ Public Class CompFEM3Menu
                                 Handles menuDisp.Click
         Dim iconf As Integer
         DataStoreCheck(iconf)
-        If iconf = 7 Then Exit Sub
+        If iconf = vbNo Then Exit Sub
         KindPost = 2
         Dim CompFEM3PostInst As New CompFEM3Post
         CompFEM3PostInst.Show()
@@ -143,7 +140,7 @@ Public Class CompFEM3Menu
                                 Handles MenuPostM.Click
         Dim iconf As Integer
         DataStoreCheck(iconf)
-        If iconf = 7 Then Exit Sub
+        If iconf = vbNo Then Exit Sub
         KindPost = 4
         Dim CompFEM3PostInst As New CompFEM3Post
         CompFEM3PostInst.Show()
@@ -153,7 +150,7 @@ Public Class CompFEM3Menu
                             Handles MenuPostKD.Click
         Dim iconf As Integer
         DataStoreCheck(iconf)
-        If iconf = 7 Then Exit Sub
+        If iconf = vbNo Then Exit Sub
         KindPost = 5
         Dim CompFEM3PostInst As New CompFEM3Post
         CompFEM3PostInst.Show()
@@ -167,7 +164,7 @@ Public Class CompFEM3Menu
         DataStoreCheck(iconf)
         ' End stops the program at once, so nothing after the check runs and no further form
         ' events follow.
-        If iconf = 7 Then Exit Sub
+        If iconf = vbNo Then Exit Sub
         End
 
     End Sub
@@ -177,7 +174,7 @@ Public Class CompFEM3Menu
                                 Handles MenuFile0.Click
         Dim iconf As Integer
         DataStoreCheck(iconf)
-        If iconf = 7 Then Exit Sub
+        If iconf = vbNo Then Exit Sub
         ' InOut 0 opens AnalDat6 for reading. MenuFile3_Click uses 1 for saving.
         InOut = 0
         Dim AnalDat6 As New AnalDat6
@@ -308,7 +305,7 @@ Public Class CompFEM3Menu
                                 Handles MenuVolume.Click
         Dim iconf As Integer
         DataStoreCheck(iconf)
-        If iconf = 7 Then Exit Sub
+        If iconf = vbNo Then Exit Sub
         Dim CompFEM3VolInst As New CompFEM3Vol
         CompFEM3VolInst.Show()
 
@@ -387,7 +384,7 @@ Public Class CompFEM3Menu
                               Handles MenuCalB.Click
         Dim iconf As Integer
         DataStoreCheck(iconf)
-        If iconf = 7 Then Exit Sub
+        If iconf = vbNo Then Exit Sub
         KindBatch = 1
         Dim CompFEM3CalBInst As New CompFEM3CalB
         CompFEM3CalBInst.Show()
@@ -408,7 +405,7 @@ Public Class CompFEM3Menu
 
         Dim iconf As Integer
         DataStoreCheck(iconf)
-        If iconf = 7 Then Exit Sub
+        If iconf = vbNo Then Exit Sub
         KindPost = 3
         Dim CompFEM3PostInst As New CompFEM3Post
         CompFEM3PostInst.Show()
