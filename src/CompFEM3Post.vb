@@ -71,7 +71,7 @@ Public Class CompFEM3Post
     Private Sub ResDataTreat()
 
         Dim ss, sbuf, file As String
-        Dim id, j, n, nbroke, kak As Integer
+        Dim id, j, n, nbound, kak As Integer
         Dim n1(5) As Integer
         Dim nx(5) As Integer
         Dim val, k, tot As Single
@@ -103,13 +103,13 @@ Public Class CompFEM3Post
 
         ss = f0.ReadLine()
 
-        nbroke = 0
+        nbound = 0
         Dim s() As String
         Do
             ss = f0.ReadLine()
             s = ss.Split(",")
             ' Reaction rows end at the first line whose leading field is longer than 10
-            ' characters. nbroke then holds the row count that ResFileMakeU rewrites.
+            ' characters. nbound then holds the row count that ResFileMakeU rewrites.
             If Len(s(0)) > 10 Then Exit Do
             For id = 1 To 6
                 val = Math.Abs(CSng(s(id)))
@@ -123,7 +123,7 @@ Public Class CompFEM3Post
                     End If
                 End If
             Next
-            nbroke = nbroke + 1
+            nbound = nbound + 1
         Loop
 
         Do
@@ -243,7 +243,7 @@ Public Class CompFEM3Post
             Dim kbuf(NpointC) As Integer
             Call NodeCount(kak, kbuf)
 
-            Call ResFileMakeU(Fy, file, n, j, nbroke, kak, n1, nx)
+            Call ResFileMakeU(Fy, file, n, j, nbound, kak, n1, nx)
 
             If IO.File.Exists(sbuf) Then
                 IO.File.Delete(sbuf)
