@@ -22,8 +22,8 @@ Public Class AnalDat8
 
         If MsgBox("移動した構造データをファイルへ出力しますか？", MsgBoxStyle.YesNo, "ファイル保存") = MsgBoxResult.Yes Then
             InOut = 1
-            Dim form2 As New AnalDat6
-            form2.Show()
+            Dim AnalDat6Inst As New AnalDat6
+            AnalDat6Inst.Show()
         End If
         Me.Close()
 
