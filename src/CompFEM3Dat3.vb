@@ -18,7 +18,7 @@ Public Class CompFEM3Dat3
             If iR = 0 Then ic = ic + 1
         Next i
         ' The first pass only counts the matching nodes so the new arrays can be sized once. The
-        ' second pass at 612 must use the same test, or the entries will not fit.
+        ' second pass below must use the same test, or the entries will not fit.
         ic = NboundPC + ic
         ReDim NrestP2(ic), JdirectP2(ic, 6), VdirectP2(ic, 6)
         If NboundPC > 0 Then
