@@ -1,7 +1,5 @@
 Public Class CompFEM3Post
 
-    Private Nboundb As Integer
-
     ''' <summary>
     ''' Shows a fixed selection of lines from the max-value sections of the result file and can copy
     ''' them to the clipboard as text.
