@@ -437,12 +437,11 @@ Partial Module CompFEM3Com
     ''------------------------------------------------------------------
     Public Sub DispRateSet(ByRef ratio As Single, ByVal tfdb(,) As Single)
 
-        Dim xxm, zz As Single
+        Dim xxm As Single
 
         Call AxisCheck(KE1, KE2, xxm, AxisMax, AxisMin, Xdata, Ydata, Zdata)
-        zz = DispMax(KE1, KE2, tfdb)
         ' Example: a largest displacement of 0.02 and an xxm of 10 give 0.002 before AdjustRatio.
-        ratio = zz / xxm
+        ratio = DispMax(KE1, KE2, tfdb) / xxm
         Call AdjustRatio(ratio)
 
     End Sub
@@ -453,12 +452,12 @@ Partial Module CompFEM3Com
     Public Sub DistComp(ByRef ic As Integer, ByVal kbuf() As Integer)
 
         Dim ib, in1, i, j, k As Integer
-        Dim xz, eps As Single
+        Dim xz, ws As Single
         Dim m1, m2, m3 As Integer
         Dim a, b, xm, ym, zm, ru1, ru2, dx, dy, dz, dd1 As Single
         Dim xbuf(2), x1(2), ybuf(2), y1(2) As Single
         m1 = 8
-        eps = 0.25
+        ws = 0.25
         ic = -1
         ' Face edges join the odd entries 1-3, 3-5, 5-7 and 7-1 (index 9 wraps to 1). Even entries
         ' are not read.
@@ -529,7 +528,7 @@ Partial Module CompFEM3Com
         Next
 ex1:
         ' This fallback runs when no edges cross on screen and compares the centres of the four
-        ' corners. eps = 0.25 averages them, e.g. x values 0, 2, 2, 0 give 1.
+        ' corners. ws = 0.25 averages them, e.g. x values 0, 2, 2, 0 give 1.
         If ic < 0 Then
             xm = 0.0#
             ym = 0.0#
@@ -540,9 +539,9 @@ ex1:
                 ym = ym + Ymodel(m2)
                 zm = zm + Zmodel(m2)
             Next
-            xm = eps * xm
-            ym = eps * ym + Rlenmodel
-            zm = eps * zm - Eyeh
+            xm = ws * xm
+            ym = ws * ym + Rlenmodel
+            zm = ws * zm - Eyeh
             ru1 = xm * xm + ym * ym + zm * zm
             xm = 0.0#
             ym = 0.0#
@@ -553,9 +552,9 @@ ex1:
                 ym = ym + Ymodel(m2)
                 zm = zm + Zmodel(m2)
             Next
-            xm = eps * xm
-            ym = eps * ym + Rlenmodel
-            zm = eps * zm - Eyeh
+            xm = ws * xm
+            ym = ws * ym + Rlenmodel
+            zm = ws * zm - Eyeh
             ru2 = xm * xm + ym * ym + zm * zm
             If ru1 < ru2 Then
                 ic = 0

@@ -59,11 +59,11 @@ Partial Module CompFEM3Com
 
             '   境界条件の種類
             NdimC = 6       'ＸＹＺ方向移動・回転
-            MpropC = 14     '　荷重パラメータ数
+            MpropC = 14     '　材料データの成分数
 
             ' ReDim clears earlier contents and sizes each array to count+1. Index 0 is left unused
             ' because every loop runs from 1 to the count.
-            ReDim KindEC(NelemC)        ' 要素番号
+            ReDim KindEC(NelemC)        ' 要素種類
             ReDim NNelemC(NelemC, 20)
             ReDim NumMatC(NelemC)       ' 要素の要素属性
 
@@ -93,7 +93,7 @@ Partial Module CompFEM3Com
             If nn >= 3 Then
                 For n = 1 To NelemC
                     inpstr1 = A1.ReadLine.Split(",")
-                    KindEC(n) = CInt(inpstr1(1))    '　要素番号
+                    KindEC(n) = CInt(inpstr1(1))    '　要素種類
                     NumMatC(n) = CInt(inpstr1(2))   '　要素の要素属性
                     For k = 1 To 2
                         NNelemC(n, k) = CInt(inpstr1(k + 2))
@@ -290,7 +290,7 @@ Partial Module CompFEM3Com
 
             '   境界条件の種類
             NdimC = 6       'ＸＹＺ方向移動・回転
-            MpropC = 14     '　荷重パラメータ数
+            MpropC = 14     '　材料データの成分数
 
             ReDim KindEC(NelemC)
             ReDim NNelemC(NelemC, 20)

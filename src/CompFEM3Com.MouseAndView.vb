@@ -164,9 +164,9 @@ fin:
 
     Public Sub MDatSet2(ByVal nm1 As Integer, ByVal nm2 As Integer)
 
-        'This routine is used to copy stiffness matrix,
+        'This routine is used to copy the material data,
         'DataMatC(i, j).
-        'Also the number of equations is changed.
+        'Also the number of materials is changed.
 
         Dim dum(,) As Single
         ReDim dum(0 To nm1, 0 To 14)
@@ -409,8 +409,6 @@ fin:
         Dim v As Single
         Dim d As Single
         Dim dmin As Single
-        Dim xt As Single
-        Dim yt As Single
         Dim kcheck() As Integer
 
         ReDim kcheck(0 To NpointC)
@@ -429,10 +427,8 @@ fin:
                 i = KsurfPoint(j)
                 If kcheck(i) = 0 Then
                     kcheck(i) = 1
-                    xt = xmb(i)
-                    yt = ymb(i)
-                    u = xt - xb
-                    v = yt - yb
+                    u = xmb(i) - xb
+                    v = ymb(i) - yb
                     d = u * u + v * v
                     If kp = 0 Or d < dmin Then
                         kp = i
@@ -446,10 +442,8 @@ LineCheck:
                 i = NNelemC(ke, j)
                 If kcheck(i) = 0 Then
                     kcheck(i) = 1
-                    xt = xmb(i)
-                    yt = ymb(i)
-                    u = xt - xb
-                    v = yt - yb
+                    u = xmb(i) - xb
+                    v = ymb(i) - yb
                     d = u * u + v * v
                     If kp = 0 Or d < dmin Then
                         kp = i
@@ -552,14 +546,14 @@ nextns:
         ' Val reads non-numeric lines as 0. The line order must match OptFileOut.
         Try
 
-            Dim os As New System.IO.StreamReader(fnopt)
+            Dim sr As New System.IO.StreamReader(fnopt)
             Dim i As Integer
             For i = 1 To 3
-                Koption(i) = Val(os.ReadLine)
+                Koption(i) = Val(sr.ReadLine)
             Next i
-            Kscreen = Val(os.ReadLine)
-            KcomSide = Val(os.ReadLine)
-            os.Close()
+            Kscreen = Val(sr.ReadLine)
+            KcomSide = Val(sr.ReadLine)
+            sr.Close()
         Catch
         End Try
 
@@ -570,14 +564,14 @@ nextns:
         Dim fnopt As String
         fnopt = DirOpen & "\CompFEM3Menu.tmp"
 
-        Dim os As New System.IO.StreamWriter(fnopt)
+        Dim sw As New System.IO.StreamWriter(fnopt)
         Dim i As Integer
         For i = 1 To 3
-            os.WriteLine(Koption(i))
+            sw.WriteLine(Koption(i))
         Next i
-        os.WriteLine(Kscreen)
-        os.WriteLine(KcomSide)
-        os.Close()
+        sw.WriteLine(Kscreen)
+        sw.WriteLine(KcomSide)
+        sw.Close()
 
     End Sub
 
@@ -987,14 +981,14 @@ nextes:
     End Sub
 
     ''' <summary>
-    ''' kh is 0 only when the ranges overlap by at least epsL in both x and y. With x ranges 0..5
-    ''' and 4.9..10 and epsL 0.2, 5 &lt; 5.1, so kh = 1.
+    ''' kh is 0 only when the ranges overlap by at least eps in both x and y. With x ranges 0..5
+    ''' and 4.9..10 and eps 0.2, 5 &lt; 5.1, so kh = 1.
     ''' </summary>
-    Public Sub RangeCheck(ByRef kh As Integer, ByVal epsL As Single, ByRef xrange() As Single, ByRef xrange2() As Single, ByRef yrange() As Single, ByRef yrange2() As Single)
+    Public Sub RangeCheck(ByRef kh As Integer, ByVal eps As Single, ByRef xrange() As Single, ByRef xrange2() As Single, ByRef yrange() As Single, ByRef yrange2() As Single)
 
         kh = 0
-        If xrange(2) < xrange2(1) + epsL Or xrange2(2) < xrange(1) + epsL Then GoTo 10
-        If yrange(2) < yrange2(1) + epsL Or yrange2(2) < yrange(1) + epsL Then GoTo 10
+        If xrange(2) < xrange2(1) + eps Or xrange2(2) < xrange(1) + eps Then GoTo 10
+        If yrange(2) < yrange2(1) + eps Or yrange2(2) < yrange(1) + eps Then GoTo 10
         Exit Sub
 
 10:

@@ -332,12 +332,12 @@ Partial Module CompFEM3Com
     End Sub
     Sub UseFileAIn() 'ファイル管理データの吸い上げ
         Dim i As Integer
-        Dim Filename As String
-        Filename = DirOpen & "\CompFEM3UFileA.tmp"
+        Dim fn As String
+        fn = DirOpen & "\CompFEM3UFileA.tmp"
         ' Any exception, including a missing file, is ignored. Entries read before the failure
         ' stay in place, and slots past the last line read keep their old contents.
         Try
-            Dim sr As New System.IO.StreamReader(Filename)
+            Dim sr As New System.IO.StreamReader(fn)
             i = 0
             While sr.Peek() <> -1
                 i = i + 1
@@ -350,10 +350,10 @@ Partial Module CompFEM3Com
     End Sub
     Sub UseFileAOut() 'データの書き出し
         Dim i As Integer
-        Dim Filename As String
-        Filename = DirOpen & "\CompFEM3UFileA.tmp"
+        Dim fn As String
+        fn = DirOpen & "\CompFEM3UFileA.tmp"
         ' The file is overwritten with the current list on every call.
-        Dim sw As New System.IO.StreamWriter(Filename)
+        Dim sw As New System.IO.StreamWriter(fn)
         For i = 1 To 6
             ' The list ends at the first empty entry. A Nothing entry also compares equal to "" in
             ' VB, so it stops the list too.

@@ -271,7 +271,7 @@ Label2200:
         Dim nbmax, i, k, nb, ka, kb, kalb, kblb, nx, ny As Integer
         '-- 初期化: nbmax=0
         nbmax = 0
-        For k = 1 To NelemC 'ベクトル変換 %3
+        For k = 1 To NelemC
             If KindEC(k) = 0 Then
                 nx = 20
             Else
