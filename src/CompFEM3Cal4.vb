@@ -2292,7 +2292,7 @@ Public Class CompFEM3Cal4
         Dim Cbuf, Cwork As String
         Application.DoEvents()
         Dim Rsum, Rtotal As Single
-        Dim Kbase, Ik, Im, IL, Nw, Nxb, NC, I2, K1, K2, NA, Ie, N2, Np, Nvarb As Integer
+        Dim Kbase, Ik, Im, IL, Nbase, Nxb, NC, I2, K1, K2, NA, Ie, N2, Np, Nvarb As Integer
         Dim LE, I, J, K, Ke, L, KK As Integer
         Dim E, Eee, Poisson As Double
         '
@@ -2320,7 +2320,7 @@ Public Class CompFEM3Cal4
 
             '
             For IL = 1 To Kbase
-                Nw = NxF * (IL - 1)
+                Nbase = NxF * (IL - 1)
                 If IL = 1 Then
                     K1 = 1
                 Else
@@ -2329,7 +2329,7 @@ Public Class CompFEM3Cal4
                 If IL < Kbase Then
                     K2 = NxF + mh - 1
                 Else
-                    K2 = Nxb - Nw
+                    K2 = Nxb - Nbase
                 End If
 
                 ' The last mh − 1 rows of the previous window become the first rows of this one.
@@ -2356,8 +2356,8 @@ Public Class CompFEM3Cal4
 
                 ' LE to NA is the range of equations first assembled in this window. Prescribed
                 ' values are applied only inside it, so each one is applied once per pass.
-                LE = Nw + K1
-                NA = Nw + K2
+                LE = Nbase + K1
+                NA = Nbase + K2
                 Ke = NA + mh - 1
                 If Ke > Nxb Then Ke = Nxb
                 Application.DoEvents()
@@ -2371,10 +2371,10 @@ Public Class CompFEM3Cal4
                     GG.Clear(Color.White)
                     GG.DrawString(Cwork, Myfont, Newbrush, 1, 1)
                     If KindEC(Ie) = 0 Then
-                        ElemMatrix(Ie, istage, N2, Eee, Poisson, Nw, K1, K2, Np)
+                        ElemMatrix(Ie, istage, N2, Eee, Poisson, Nbase, K1, K2, Np)
                         Nvarb = 60
                     Else
-                        ElemMatrixBar(Ie, istage, Nw, K1, K2, Np)
+                        ElemMatrixBar(Ie, istage, Nbase, K1, K2, Np)
                         If KindEC(Ie) = 1 Then
                             Nvarb = 6
                         Else
@@ -2382,7 +2382,7 @@ Public Class CompFEM3Cal4
                         End If
                     End If
 
-                    If Np > 0 Then StoreD(Nvarb, mh, Nw, K1, K2)
+                    If Np > 0 Then StoreD(Nvarb, mh, Nbase, K1, K2)
                     '
 
                     If I2 < 99 Then
@@ -2392,14 +2392,14 @@ Public Class CompFEM3Cal4
                         I2 = 0
                     End If
                 Next Ie
-                If NspringC > 0 Then SpringSetD(mh, Nw, K1, K2)
+                If NspringC > 0 Then SpringSetD(mh, Nbase, K1, K2)
 
                 For K = 1 To NBvar
                     L = Lcomp(KBfix(K))
                     If LE <= L And L <= NA Then
                         E = VBfix(K)
-                        For I2 = Nw + 1 To Ke
-                            I = I2 - Nw
+                        For I2 = Nbase + 1 To Ke
+                            I = I2 - Nbase
                             If I2 < L Then
                                 Ik = L - I2 + 1
                                 If Ik <= mh Then
@@ -2436,15 +2436,15 @@ Public Class CompFEM3Cal4
                 If Kbase < NDmatrix And IL = Kbase Then
                     For I = NC - mh + 2 To NC
                         For K = NC - I + 2 To mh
-                            Im = Nw + I
+                            Im = Nbase + I
                             I2 = Im + K - 1
                             Tf(Im) = Tf(Im) - Tk(I, K) * Tf(I2)
                             Tk(I, K) = 0
                         Next
                     Next
                 End If
-                K1 = Nw + 1
-                K2 = Nw + NC
+                K1 = Nbase + 1
+                K2 = Nbase + NC
                 ' Eliminates only NC rows; the trailing mh − 1 rows stay in Tk for the next
                 ' window.
                 Call Solver1D(mh, K1, K2, NA)
@@ -2457,8 +2457,8 @@ Public Class CompFEM3Cal4
                 End If
             Next IL
             '
-            Nw = NxF * (Kbase - 1)
-            K1 = Nw + 1
+            Nbase = NxF * (Kbase - 1)
+            K1 = Nbase + 1
             K2 = Nxb
             ' Back-substitution covers only the rows of this pass's last window; earlier windows
             ' are solved by later passes with a smaller Kbase.
@@ -2579,7 +2579,7 @@ Public Class CompFEM3Cal4
         '
     End Sub
     Private Sub ResFile2(ByVal Mb As Integer)
-        Dim Nw, Ne As Integer
+        Dim Nrow, Ne As Integer
         Dim Cbuf As String
 
         If NDmatrix > 1 Then
@@ -2591,12 +2591,12 @@ Public Class CompFEM3Cal4
         Cbuf = "計算マトリックスの変数個数、ハーフバンド幅、保存インデックス数"
         SwK.WriteLine(Cbuf)
         If NDmatrix = 1 Then
-            Nw = Neff
+            Nrow = Neff
         Else
-            Nw = NxF + Mb - 1
+            Nrow = NxF + Mb - 1
         End If
         ' Counts array entries including index 0: Neff = 1000 and Mb = 50 give 1001 × 51 = 51051.
-        Ne = (Nw + 1) * (Mb + 1)
+        Ne = (Nrow + 1) * (Mb + 1)
         Cbuf = "   " + Str(Neff) + ",   " + Str(Mb) + ",   " + Str(Ne)
         SwK.WriteLine(Cbuf)
         SwK.WriteLine(DotLine)
@@ -3088,7 +3088,7 @@ Public Class CompFEM3Cal4
     Private Sub SpringSet()
         Dim I, J, JL, K, L, M, N, N1, N2, IP As Integer
         Dim R As Single
-        Dim Cosb(3), V1(3), V2(3), Fbuf(3), Cbuf(3) As Single
+        Dim Cosb(3), V1(3), V2(3), Cbuf(3), Fbuf(3) As Single
         '
         For I = 1 To NspringC
             If KPspringC(I, 2) = 0 Then
@@ -3112,8 +3112,8 @@ Public Class CompFEM3Cal4
                 V2(3) = Zdata(N2)
                 CosCalc2(V1, V2, Cosb)
                 For J = 1 To 3
-                    Fbuf(J) = CspringC(I, 1) * Cosb(J)
-                    Cbuf(J) = FspringC(I, 1) * Cosb(J)
+                    Cbuf(J) = CspringC(I, 1) * Cosb(J)
+                    Fbuf(J) = FspringC(I, 1) * Cosb(J)
                 Next
                 N1 = NvarPSum(Kcomp(N1) - 1)
                 N2 = NvarPSum(Kcomp(N2) - 1)
@@ -3129,26 +3129,26 @@ Public Class CompFEM3Cal4
                         J = J + 1
                         N = Lcomp(J)
                         If N > 0 Then
-                            Tk(N, 1) = Tk(N, 1) - Fbuf(K) * Cosb(K)
-                            Tf(N) = Tf(N) + R * Cbuf(K)
+                            Tk(N, 1) = Tk(N, 1) - Cbuf(K) * Cosb(K)
+                            Tf(N) = Tf(N) + R * Fbuf(K)
                             If K < 3 Then
                                 For L = K + 1 To 3
                                     JL = J - K + L
                                     M = Lcomp(JL)
-                                    If M > 0 Then Tk(N, M - N + 1) = Tk(N, M - N + 1) - Fbuf(K) * Cosb(L)
+                                    If M > 0 Then Tk(N, M - N + 1) = Tk(N, M - N + 1) - Cbuf(K) * Cosb(L)
                                 Next
                             End If
                             If IP = 1 And N1 < N2 Then
                                 For L = 1 To 3
                                     JL = N2 + L
                                     M = Lcomp(JL)
-                                    If M > 0 Then Tk(N, M - N + 1) = Tk(N, M - N + 1) + Fbuf(K) * Cosb(L)
+                                    If M > 0 Then Tk(N, M - N + 1) = Tk(N, M - N + 1) + Cbuf(K) * Cosb(L)
                                 Next
                             ElseIf IP = 2 And N2 < N1 Then
                                 For L = 1 To 3
                                     JL = N1 + L
                                     M = Lcomp(JL)
-                                    If M > 0 Then Tk(N, M - N + 1) = Tk(N, M - N + 1) + Fbuf(K) * Cosb(L)
+                                    If M > 0 Then Tk(N, M - N + 1) = Tk(N, M - N + 1) + Cbuf(K) * Cosb(L)
                                 Next
                             End If
                         End If
@@ -3360,7 +3360,7 @@ Public Class CompFEM3Cal4
                            ByVal sx As Double, ByVal sy As Double, ByVal sz As Double, _
                            ByVal txy As Double, ByVal tyz As Double, ByVal tzx As Double)
         Dim N, IC As Integer
-        Dim S1, S2, S3, S5, S6, SG, Root, Zc, Chin, Rmax, Rmin As Double
+        Dim S1, S2, S3, Rleft, Rright, SG, Root, Zc, Chin, Rmax, Rmin As Double
         Dim Eu(2) As Double
         Dim Zbuf(10) As Single
         Dim Cbuf As String
@@ -3415,15 +3415,15 @@ Public Class CompFEM3Cal4
         ' bracket end, which is then the root.
         S1 = Rmax - Rmin
         Root = Chin
-        S5 = Chin
-        S6 = Chin + S1
-        EquaCalc(Eu, Root, S5, S6)
+        Rleft = Chin
+        Rright = Chin + S1
+        EquaCalc(Eu, Root, Rleft, Rright)
         '
         Zbuf(7) = Root
         Root = Zc
-        S5 = Zc - S1
-        S6 = Zc
-        EquaCalc(Eu, Root, S5, S6)
+        Rleft = Zc - S1
+        Rright = Zc
+        EquaCalc(Eu, Root, Rleft, Rright)
         '
         Zbuf(8) = Root
         ' τmax is half the principal range and σmises is built from the six components; the sx =

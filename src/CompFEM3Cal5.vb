@@ -816,22 +816,22 @@ Public Class CompFEM3Cal5
         '
         '           立体要素の場合の要素マトリックスの設定
         '               ie  ：要素番号（入力値）
-        Dim Node, J, K, L, Nbase As Integer
+        Dim Node, J, K, L, NIE As Integer
         Dim Nvar As Integer
         Dim H, H1, H2, R As Double
         '
-        Nbase = CompFEM3Com.NumMatC(ie)
+        NIE = CompFEM3Com.NumMatC(ie)
         '
         '   物性テンソルの設定
-        If Nbase <> kb Then
+        If NIE <> kb Then
             For K = 1 To 6
                 For L = 1 To 6
                     D(K, L) = 0.0
                 Next L
             Next K
-            kb = Nbase
-            e = CompFEM3Com.DataMatC(Nbase, 1)
-            rnu = CompFEM3Com.DataMatC(Nbase, 2)
+            kb = NIE
+            e = CompFEM3Com.DataMatC(NIE, 1)
+            rnu = CompFEM3Com.DataMatC(NIE, 2)
             R = e / ((1.0# + rnu) * (1.0# - 2.0 * rnu))
             H = R * (1.0# - rnu)
             H1 = R * rnu
