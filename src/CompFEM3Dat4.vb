@@ -104,8 +104,8 @@ Public Class CompFEM3Dat4
         KdataChange = 1
         If MsgBox("新しい構造データをファイルへ出力しますか？", MsgBoxStyle.YesNo, "計算終了確認") = MsgBoxResult.Yes Then
             InOut = 1
-            Dim form2 As New AnalDat6
-            form2.Show()
+            Dim AnalDat6Inst As New AnalDat6
+            AnalDat6Inst.Show()
         End If
         Me.Close()
     End Sub

@@ -614,8 +614,8 @@ Public Class CompFEM3Dat9
         If MsgBox("合成構造を解析用データファイルへ出力しますか？", _
                     MsgBoxStyle.YesNo, "計算終了確認") = MsgBoxResult.Yes Then
             CompFEM3Com.InOut = 1
-            Dim kdat As New AnalDat6
-            kdat.Show()
+            Dim AnalDat6Inst As New AnalDat6
+            AnalDat6Inst.Show()
         End If
         ' The form closes whether or not the export form was opened, and the combined data stays
         ' in CompFEM3Com.

@@ -13,8 +13,8 @@ Public Class CompFEM3Menu
         If iconf = vbNo Then Exit Sub
         Fm = UFileA(i)
         InOut = 0
-        Dim AnalDat6 As New AnalDat6
-        AnalDat6.Show()
+        Dim AnalDat6Inst As New AnalDat6
+        AnalDat6Inst.Show()
     End Sub
     ''' <summary>
     ''' Rebuilds the six recent-file items from UFileA(1) to UFileA(6). An empty entry disables its
@@ -177,8 +177,8 @@ Public Class CompFEM3Menu
         If iconf = vbNo Then Exit Sub
         ' InOut 0 opens AnalDat6 for reading. MenuFile3_Click uses 1 for saving.
         InOut = 0
-        Dim AnalDat6 As New AnalDat6
-        AnalDat6.Show()
+        Dim AnalDat6Inst As New AnalDat6
+        AnalDat6Inst.Show()
     End Sub
 
     Private Sub MenuFile1_Click(ByVal sender As System.Object, _
@@ -193,8 +193,8 @@ Public Class CompFEM3Menu
                                 ByVal e As System.EventArgs) _
                                 Handles MenuFile3.Click
         InOut = 1
-        Dim AnalDat6 As New AnalDat6
-        AnalDat6.Show()
+        Dim AnalDat6Inst As New AnalDat6
+        AnalDat6Inst.Show()
 
     End Sub
 
