@@ -6,7 +6,7 @@
 Public Class CompFEM3Dat2
     'データ入力
     '  Inum, Jnum　現在表示している行と列
-    '  Istage　現在表示しているデータの種類（0:要素、1:座標、2:材料、3:境界条件、4:集中荷重、25自重倍率）
+    '  KStage　現在表示しているデータの種類（0:要素、1:座標、2:材料、3:境界条件、4:集中荷重、25自重倍率）
     Dim DataBuf(,) As String   '1行のデータのためのバッファー
     ''' <summary>
     ''' Inum is the first shown row and Jnum the first shown column used by the Disp methods.
@@ -368,8 +368,8 @@ Public Class CompFEM3Dat2
             Case 7
                 For I = 1 To NsurfC
                     Itemp = I - 1
-                    KPsurfC(I, 1) = Val(DataBuf(1, Itemp))  'NsurfP
-                    KPsurfC(I, 2) = Val(DataBuf(2, Itemp))  'NsurfP
+                    KPsurfC(I, 1) = Val(DataBuf(1, Itemp))  '要素番号
+                    KPsurfC(I, 2) = Val(DataBuf(2, Itemp))  '面番号
                     For J = 1 To 3
                         PsurfC(I, J) = Val(DataBuf(J + 2, Itemp)) 'PsurfC
                     Next J
@@ -867,7 +867,7 @@ Public Class CompFEM3Dat2
         Dim split2() As Char = {ControlChars.Tab, ","c}      '列での分割（タブおよび",")
         Dim row_data() As String           '1行の文字列
         Dim Ylast As Integer               'データ行の上限
-        Dim Jdata As Integer               'データ列の上限
+        Dim Jdata As Integer               'データ行の上限
         Dim JendD As Integer               '貼り付け列の上限
         Dim Xkey As Single                 '行削除の印
 
@@ -1129,9 +1129,9 @@ Public Class CompFEM3Dat2
                         If L <= JendD And L > 0 Then
                             Select Case L
                                 Case 1
-                                    KPsurfC(Itemp, 1) = Val(row_data(K))  'NsurfP
+                                    KPsurfC(Itemp, 1) = Val(row_data(K))  '要素番号
                                 Case 2
-                                    KPsurfC(Itemp, 2) = Val(row_data(K))  'NsurfP
+                                    KPsurfC(Itemp, 2) = Val(row_data(K))  '面番号
                                 Case Else
                                     PsurfC(Itemp, L - 2) = Val(row_data(K)) 'PsurfC
                             End Select
@@ -1330,7 +1330,7 @@ Public Class CompFEM3Dat2
 
     Private Sub Button1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles Button1.Click
         'データ設定
-        Dim Ixxx As Integer
+        Dim Kfound As Integer
 
         ' Kchange is set by any key or mouse-up in the grid and by bulk copy. Without it, the grid
         ' is not stored before the stage changes.
@@ -1366,58 +1366,58 @@ Public Class CompFEM3Dat2
         KStage = KStage + 1
         'データへの入力を省略できる場合はスキップする
         If KStage < 10 Then
-            Ixxx = 0
+            Kfound = 0
             Do
                 Select Case KStage
                     Case 1     '節点データ
                         If Koption(3) = 0 Then
                             KStage = KStage + 1
                         Else
-                            Ixxx = 1
+                            Kfound = 1
                         End If
                     Case 2    '材料データ
-                        Ixxx = 1
+                        Kfound = 1
                     Case 3    '拘束節点
                         If NboundPC = 0 Then
                             KStage = KStage + 1
                         Else
-                            Ixxx = 1
+                            Kfound = 1
                         End If
                     Case 4    '拘束面
                         If NboundSC = 0 Then
                             KStage = KStage + 1
                         Else
-                            Ixxx = 1
+                            Kfound = 1
                         End If
                     Case 5    '荷重節点
                         If NforceC = 0 Then
                             KStage = KStage + 1
                         Else
-                            Ixxx = 1
+                            Kfound = 1
                         End If
                     Case 6    '座標位置荷重
                         If NforceAC = 0 Then
                             KStage = KStage + 1
                         Else
-                            Ixxx = 1
+                            Kfound = 1
                         End If
                     Case 7    '表面分布荷重
                         If NsurfC = 0 Then
                             KStage = KStage + 1
                         Else
-                            Ixxx = 1
+                            Kfound = 1
                         End If
                     Case 8    'バネ支持
                         If NspringC = 0 Then
                             KStage = KStage + 1
                         Else
-                            Ixxx = 1
+                            Kfound = 1
                         End If
                     Case 9    '自重
                         If KindGravC = 0 Then KStage = KStage + 1
-                        Ixxx = 1
+                        Kfound = 1
                 End Select
-            Loop While Ixxx = 0
+            Loop While Kfound = 0
         End If
 
         ' A new stage starts at the top-left cell with the change flag cleared.
@@ -1445,8 +1445,8 @@ Public Class CompFEM3Dat2
                 GDatDisp()
             ' Past the last stage, the form hands back to CompFEM3Dat1.
             Case 10
-                Dim Forme As New CompFEM3Dat1
-                Forme.Show()   '呼ぶ
+                Dim newForm As New CompFEM3Dat1
+                newForm.Show()   '呼ぶ
                 Me.Close()
         End Select
 
