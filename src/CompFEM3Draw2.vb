@@ -1092,9 +1092,9 @@ Public Class CompFEM3Draw2
         End If
     End Sub
     Private Sub HDatStoreS(ByVal kind As Integer) '表面分布荷重データの一括格納
-        Dim ix As Integer, i2 As Integer, kx As Integer, ie As Integer, kdir As Integer, kdd As Integer
-        Dim knd As Integer, Kset As Integer
-        Dim kknd As Integer, kdp As Integer, idir As Integer
+        Dim ix As Integer, i2 As Integer, kx As Integer, ie As Integer, kdir As Integer
+        Dim Kset As Integer, Ke As Integer, Ksx As Integer
+        Dim kknd As Integer, idir As Integer
         Dim pdata(3) As Single
         Dim Kfs2(,) As Integer, p2(,) As Single
 
@@ -1137,9 +1137,9 @@ Public Class CompFEM3Draw2
             kx = NsurfC
             For ie = 1 To NelemC
                 If KindEC(ie) = 0 Then
-                    kdp = 6 : Else : kdp = 1
+                    kknd = 6 : Else : kknd = 1
                 End If
-                For Kdir = 1 To kdp
+                For Kdir = 1 To kknd
                     If KAppSide(ie, Kdir) > 0 Then
                         kx += 1 : KPsurfC(kx, 1) = ie : KPsurfC(kx, 2) = Kdir
                         For i2 = 1 To 3
@@ -1162,10 +1162,10 @@ Public Class CompFEM3Draw2
             For Kdir = 1 To kknd
                 If KAppSide(ie, Kdir) > 0 Then
                     For i2 = 1 To NsurfC
-                        knd = KPsurfC(i2, 1) : kdd = KPsurfC(i2, 2)
+                        Ke = KPsurfC(i2, 1) : Ksx = KPsurfC(i2, 2)
                         ' A match needs both the element and the side number. Only the element
                         ' number is cleared, and the compaction below drops that entry.
-                        If knd = ie And kdd = Kdir Then KPsurfC(i2, 1) = 0
+                        If Ke = ie And Ksx = Kdir Then KPsurfC(i2, 1) = 0
                     Next
                 End If
             Next
