@@ -35,8 +35,8 @@ Public Class CompFEM3Pos1
         Dim SolidPen As New Pen(Color.Black, 4)
         Dim kc, i, j, k, n, ii, jj, L, KEnew, KS, Ndiv As Integer
         Dim X1, Y1, s, t, v, xf(8), yf(8), vf(8) As Single
-        Dim ds() As Single = {0, 0, 1, 1, 0, 0.5}
-        Dim dt() As Single = {0, 0, 0, 1, 1, 0.5}
+        Dim sOff() As Single = {0, 0, 1, 1, 0, 0.5}
+        Dim tOff() As Single = {0, 0, 0, 1, 1, 0.5}
 
         If ComboBox1.SelectedIndex < 0 Then Exit Sub
         kc = ComboBox1.SelectedIndex + 1
@@ -84,8 +84,8 @@ Public Class CompFEM3Pos1
                     For i = 0 To Ndiv - 1
                         For j = 0 To Ndiv - 1
                             For k = 1 To 5
-                                s = 2 * (i + ds(k)) / Ndiv - 1
-                                t = 2 * (j + dt(k)) / Ndiv - 1
+                                s = 2 * (i + sOff(k)) / Ndiv - 1
+                                t = 2 * (j + tOff(k)) / Ndiv - 1
                                 Call ShapeFunc(0, s, t, 1)
                                 X1 = 0 : Y1 = 0 : v = 0
                                 For jj = 1 To 8

@@ -70,7 +70,7 @@ Public Class CompFEM3Post
 
         Dim ss, sbuf, file As String
         Dim id, j, n, nbound, kak As Integer
-        Dim n1(5) As Integer
+        Dim kind(5) As Integer
         Dim nx(5) As Integer
         Dim val, k, tot As Single
         Dim tst(5) As Single
@@ -147,13 +147,13 @@ Public Class CompFEM3Post
             End If
         Next
 
-        ' A group whose maximum is 0 holds only zeros and keeps n1 = nx = 0; RoundPrep would never
+        ' A group whose maximum is 0 holds only zeros and keeps kind = nx = 0; RoundPrep would never
         ' end on it.
         tot = tst(1) * k
-        If tot > 0 Then Call RoundPrep(n1(1), nx(1), tot)
+        If tot > 0 Then Call RoundPrep(kind(1), nx(1), tot)
 
         tot = tst(2) * k
-        If tot > 0 Then Call RoundPrep(n1(2), nx(2), tot)
+        If tot > 0 Then Call RoundPrep(kind(2), nx(2), tot)
 
 
         Do
@@ -205,7 +205,7 @@ Public Class CompFEM3Post
 
         For id = 3 To 5
             tot = tst(id) * k
-            If tot > 0 Then Call RoundPrep(n1(id), nx(id), tot)
+            If tot > 0 Then Call RoundPrep(kind(id), nx(id), tot)
         Next
 
         ' The FileOk handler sets KfileOK to 1, so it stays 0 when the dialog is cancelled and
@@ -241,7 +241,7 @@ Public Class CompFEM3Post
             Dim kbuf(NpointC) As Integer
             Call NodeCount(kak, kbuf)
 
-            Call ResFileMakeU(Fy, file, n, j, nbound, kak, n1, nx)
+            Call ResFileMakeU(Fy, file, n, j, nbound, kak, kind, nx)
 
             If IO.File.Exists(sbuf) Then
                 IO.File.Delete(sbuf)
